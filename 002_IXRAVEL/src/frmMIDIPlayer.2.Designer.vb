@@ -1,0 +1,4 @@
+Partial Class frmMIDIPlayer
+    Inherits System.Windows.Forms.Form
+
+End Class

@@ -1,0 +1,21 @@
+Public Class frmViewMIDIScoreRankInfo
+  Public MIDIID As Integer
+  Public MIDIFileName As String
+  Private WithEvents timerRefresh As New Windows.Forms.Timer
+
+  Private Sub frmViewRankInfo_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Me.Text = "关于 " + System.IO.Path.GetFileName(MIDIFileName) + " 的排名"
+    Me.wbReviewInfo.Url = New System.Uri("http://" + IXRAVELNet.WebServer + "/ClientPage/ViewMIDIScoreRank.aspx?ID=" + Me.MIDIID.ToString + "")
+    Me.timerRefresh.Interval = 100
+    Me.timerRefresh.Start()
+  End Sub
+
+  Private Sub btnExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExit.Click
+    Me.Dispose()
+  End Sub
+
+  Private Sub timerRefresh_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles timerRefresh.Tick
+    Me.wbReviewInfo.Refresh()
+    Me.timerRefresh.Stop()
+  End Sub
+End Class

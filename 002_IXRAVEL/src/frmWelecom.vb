@@ -1,0 +1,6 @@
+''' <summary>
+''' Labels, busy cursor and window style come from the designer partial.
+''' </summary>
+Public Class frmWelecom
+
+End Class
