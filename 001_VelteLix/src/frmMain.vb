@@ -21,7 +21,7 @@ Public Class frmMain
             'update finish
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''
             MsgBox("升级 IXRAVEL 客户端成功，接下来升级程序将自动启动新版本的 IXRAVEL 客户端。", MsgBoxStyle.Information, "IXRAVEL 客户端升级成功")
-            Shell(Path + "\IXRAVEL.exe")
+            Shell(IO.Path.GetFullPath(Path + "\IXRAVEL.exe"))
 
         Catch ex As Exception
 

@@ -15,6 +15,11 @@ Public Class clsMIDIFileAPIPlayer
                                          ByVal lpstrReturnString As String, ByVal uReturnLength As Integer, ByVal hwndCallback As Integer) As Integer
     Private Declare Function mciGetErrorString Lib "winmm.dll" Alias "mciGetErrorStringA" (ByVal dwError As Integer, ByVal lpstrBuffer As String, ByVal uLength As Integer) As Integer
 
+    Public Enum enumMIDIPlayerStatus
+        Stopped = 0
+        Playing = 1
+    End Enum
+
     Private m_Status As Integer
 
     Public ReadOnly Property Status() As Integer

@@ -570,7 +570,7 @@ Public Class clsMIDIFileInfo
                                 End If
                             Next
                             If k >= .EventInfo.Length - 1 Then
-                                MsgBox("未找到" & Format(.EventInfo(j).StartTime / 1000, "0.##") & "秒演奏音符的抬起事件", MsgBoxStyle.Exclamation, "IXRAVEL")
+                                MsgBox("未找到" & Strings.Format(.EventInfo(j).StartTime / 1000, "0.##") & "秒演奏音符的抬起事件", MsgBoxStyle.Exclamation, "IXRAVEL")
                                 .EventInfo(j).NoteOffTime = .EventInfo(j).StartTime + 1
                             End If
                         ElseIf Mid(.EventInfo(j).MIDIevent, 1, 1) = "B" And CInt("&H" & Mid(.EventInfo(j).MIDIevent, 3, 2)) = 64 And CInt("&H" & Mid(.EventInfo(j).MIDIevent, 5, 2)) > 0 Then

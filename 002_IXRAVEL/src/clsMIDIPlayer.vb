@@ -1,3 +1,9 @@
+Public Enum MidiPlayStatus As Byte
+    Stopped = 0
+    Playing = 1
+    Paused = 2
+End Enum
+
 ''' <summary>
 ''' Holds play position, speed, A–B loop and scores for one song. While playing, a periodic 1 ms
 ''' winmm timer adds 1 to TickNum and raises Tick.
@@ -86,7 +92,7 @@ Public Class clsMIDIPlayer
     ''' slot 39). Any other note throws IndexOutOfRangeException.
     ''' </summary>
     Private m_NoteState(87) As Boolean
-    Default Property NoteState(ByVal Note As Integer) As Boolean
+    Default Property NoteOn(ByVal Note As Integer) As Boolean
         Get
             Return m_NoteState(Note - 21)
         End Get

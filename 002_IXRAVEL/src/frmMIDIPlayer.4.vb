@@ -161,7 +161,7 @@ Partial Public Class frmMIDIPlayer
                             End If
 
                             '告诉屏幕上应该出现该音符需要击中该音符
-                            If MidiPlayer.PlayStatus = PlayingStatus.Playing Then    '演奏状态开始时统计音符数
+                            If MidiPlayer.PlayStatus = MidiPlayStatus.Playing Then    '演奏状态开始时统计音符数
                                 MidiPlayer.PlayedNoteCount = MidiPlayer.PlayedNoteCount + 1  '完成演奏的音符数+1
                             End If
 

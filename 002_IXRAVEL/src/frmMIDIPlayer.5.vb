@@ -9,7 +9,7 @@ Partial Public Class frmMIDIPlayer
         Dim bolFingerSprite As Boolean
         ' Fingerings can only be edited while playback is idle or paused. During playback the
         ' handler leaves the menu and FingerSprite as they are.
-        If MidiPlayer.PlayStatus = PlayStatusType.idle Or MidiPlayer.PlayStatus = PlayStatusType.paused Then
+        If MidiPlayer.PlayStatus = MidiPlayStatus.Stopped Or MidiPlayer.PlayStatus = MidiPlayStatus.Paused Then
             Dim intMouseX As Integer = MousePosition.X - pbxMain.Left '鼠标的坐标
             Dim intMouseY As Integer = MousePosition.Y - pbxMain.Top - 76
             For ayrint0 As Integer = 0 To arraySprite.Length - 1

@@ -113,7 +113,7 @@ Partial Public Class frmMIDIPlayer
     Private Sub trkbarPosition_Scroll(ByVal sender As Object, ByVal e As System.EventArgs) Handles trkbarPosition.Scroll
         MidiPlayer.TickNum = trkbarPosition.Value
         ' The value is in ms, scaled by playback speed. Example: 90000 at speed 1 shows 01:30.
-        lblPosition.Text = Format(DateAdd(DateInterval.Second, trkbarPosition.Value / MidiPlayer.PlaySpeedParameter / 1000.0, "0:0"), "mm:ss") & " / " & Format(DateAdd(DateInterval.Second, trkbarPosition.Maximum / MidiPlayer.PlaySpeedParameter / 1000.0, "0:0"), "mm:ss")
+        lblPosition.Text = Format(DateAdd(DateInterval.Second, trkbarPosition.Value / MidiPlayer.PlaySpeedParameter / 1000.0, CDate("0:0")), "mm:ss") & " / " & Format(DateAdd(DateInterval.Second, trkbarPosition.Maximum / MidiPlayer.PlaySpeedParameter / 1000.0, CDate("0:0")), "mm:ss")
         '需要刷新整个界面
         modMain.ClearKeyboard()
         ' ShowBarLineID must be updated before ShowStaticNote redraws.
@@ -131,7 +131,7 @@ Partial Public Class frmMIDIPlayer
     End Sub
 
     Public Sub StopPlayMIDI(ByVal sender As Object, ByVal e As System.EventArgs)
-        MidiPlayer.PlayStatus = clsMIDIPlayer.enumPlayStatus.Stop
+        MidiPlayer.PlayStatus = MidiPlayStatus.Stopped
     End Sub
 
     Private Sub SetPositionA(ByVal sender As Object, ByVal e As System.EventArgs)

@@ -467,6 +467,18 @@ Public Class frmMusicWorld
     End Sub
 
     ''' <summary>
+    ''' 成员列表的图标：Null、展开/折叠状态和房间角色，其后 CreatMemberPortraitInImageList 按会员号加入头像。
+    ''' </summary>
+    Private Sub CreattViewUserInfoImageList()
+        Dim imgList As New ImageList
+        For Each strKey As String In New String() {"Null", "Collapse", "Expand", "RoomManager", "RoomMasterAgent", "RoomMaster", "RoomMic", "RoomMIDI"}
+            imgList.Images.Add(strKey, New Bitmap(16, 16))
+        Next
+        tViewUserInfo.ImageList = imgList
+        tViewUserInfo.StateImageList = imgList
+    End Sub
+
+    ''' <summary>
     ''' Adds a portrait at most once per member. Non-numeric keys are skipped, and the portrait is
     ''' fetched only when no key equals the ID.
     ''' </summary>

@@ -423,11 +423,11 @@ Public Class frmNetInfo
             dtSourceCanSort.Rows(dtSourceCanSort.Rows.Count - 1)("ConnectType") = IIf(IXRAVELNet.UDPClient.arrayUDTConnect(I).ConnectType = IXRAVEL_UDT.UDTClient.ConnectType.Sender, "发送", "接收")
             ' Link states other than these three leave the state cell empty.
             Select Case IXRAVELNet.UDPClient.arrayUDTConnect(I).LinkState
-              Case IXRAVEL_UDT.UDTClient.LinkState.InitState
+              Case IXRAVEL_UDT.UDTClient.LinkState.UDPM_INIT
                 dtSourceCanSort.Rows(dtSourceCanSort.Rows.Count - 1)("LinkState") = "初始态"
-              Case IXRAVEL_UDT.UDTClient.LinkState.SynchronizeState
+              Case IXRAVEL_UDT.UDTClient.LinkState.UDPM_SYN
                 dtSourceCanSort.Rows(dtSourceCanSort.Rows.Count - 1)("LinkState") = "同步态"
-              Case IXRAVEL_UDT.UDTClient.LinkState.FinishState
+              Case IXRAVEL_UDT.UDTClient.LinkState.UDPM_FIN
                 dtSourceCanSort.Rows(dtSourceCanSort.Rows.Count - 1)("LinkState") = "完成态"
             End Select
             ' The raw speed is divided by 10000 and shown with up to three decimals, for example

@@ -279,7 +279,7 @@ Module modMain
 
             MidiPlayer.NoteOn(Note) = True
             keyNoteOn(Note)
-            If Not MidiPlayer.PlayStatus = PlayStatusCode.Playing Then
+            If Not MidiPlayer.PlayStatus = MidiPlayStatus.Playing Then
                 If Note = MidiPlayer.NextNote Then
                     If MidiPlayer.NoteOn(36) Or MidiPlayer.NoteOn(96) Or MidiPlayer.NoteOn(21) Or MidiPlayer.NoteOn(108) Then
                         ClearKeyboard()
@@ -300,8 +300,8 @@ Module modMain
 
             Dim HitType As Integer = -1
             With _frmMIDIPlayer
-                If MidiPlayer.PlayStatus = PlayStatusCode.Playing Or
-                        MidiPlayer.PlayStatus = PlayStatusCode.Paused And MidiPlayer.TrainMode Then
+                If MidiPlayer.PlayStatus = MidiPlayStatus.Playing Or
+                        MidiPlayer.PlayStatus = MidiPlayStatus.Paused And MidiPlayer.TrainMode Then
                     For i = 0 To arraySprite.Length - 1
                         If arraySprite(i).show Then
                             If arraySprite(i).note = Note And arraySprite(i).hitType = -1 Then

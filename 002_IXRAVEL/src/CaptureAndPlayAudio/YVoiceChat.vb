@@ -45,6 +45,21 @@ Public Class CaptureAudioDevice
     Private arrayCapture() As Byte
 
     ''' <summary>
+    ''' 录音缓冲分为两半，每半为一帧 intFrameSize 字节。
+    ''' </summary>
+    Sub New(ByVal CaptureDeviceGuid As Guid, ByVal intFrameSize As Integer)
+        If CaptureDeviceGuid = System.Guid.Empty Then
+            _capture = New Capture
+        Else
+            _capture = New Capture(CaptureDeviceGuid)
+        End If
+        bufferSize = intFrameSize * 2
+        captureDescription = New CaptureBufferDescription
+        captureDescription.Format = [Const].WaveFormat
+        captureDescription.BufferBytes = bufferSize
+    End Sub
+
+    ''' <summary>
     ''' This is the stream's internal array, reused for every chunk. Copy it in the NewVoice handler
     ''' before the next half overwrites it.
     ''' </summary>
