@@ -4,7 +4,7 @@ Imports System.Text
 Imports System.Threading
 
 ''' <summary>
-''' 网络客户端：通过IXRAVEL_UDT与YOPOYA服务器通信，登录、房间、聊天、房间MIDI与语音、MIDI资源信息等。
+''' 网络客户端：通过IXRAVEL_UDT与服务器通信，登录、房间、聊天、房间MIDI与语音、MIDI资源信息等。
 ''' 
 ''' 消息格式(UDT数据包的用户数据)：[主码 1字节][子码 1字节][内容]
 ''' 内容中的整数为小端序；字符串为 [长度 2字节][UTF-16字节]，称为Str；时间为Date.Ticks(8字节)。
@@ -172,15 +172,11 @@ Public Class clsNet
 
         '本机端口，被占用时依次尝试后面的端口
         Dim intPort As Integer = My.Settings.LocalPort
-        Do
-            Try
-                UDPClient = New IXRAVEL_UDT.UDTClient(intPort)
-                Exit Do
-            Catch ex As Sockets.SocketException
-                intPort += 1
-                If intPort >= My.Settings.LocalPort + LOCAL_PORT_TRIES Then Throw
-            End Try
+        Do While Not IsUDPPortFree(intPort)
+            intPort += 1
+            If intPort >= My.Settings.LocalPort + LOCAL_PORT_TRIES Then Throw New Exception("本机UDP端口 " & My.Settings.LocalPort & " 起均被占用")
         Loop
+        UDPClient = New IXRAVEL_UDT.UDTClient(intPort)
         MusicWorld.CurrentUserInfo.UserEP = New IPEndPoint() {New IPEndPoint(IPAddress.Parse("127.0.0.1"), intPort)}
 
         ThreadReceive = New Thread(AddressOf ReceiveMessagesThread)
@@ -205,6 +201,22 @@ Public Class clsNet
             Throw New Exception("服务器 " & ServerIPEndPoint.ToString & " 无应答")
         End If
     End Sub
+
+    ''' <summary>
+    ''' 端口是否空闲(UdpClient允许重复绑定，故以不可重用的套接字试绑定)
+    ''' </summary>
+    Private Shared Function IsUDPPortFree(ByVal intPort As Integer) As Boolean
+        Dim sckTest As New Sockets.Socket(Sockets.AddressFamily.InterNetwork, Sockets.SocketType.Dgram, Sockets.ProtocolType.Udp)
+        Try
+            sckTest.SetSocketOption(Sockets.SocketOptionLevel.Socket, Sockets.SocketOptionName.ReuseAddress, False)
+            sckTest.Bind(New IPEndPoint(IPAddress.Loopback, intPort))
+            Return True
+        Catch ex As Sockets.SocketException
+            Return False
+        Finally
+            sckTest.Close()
+        End Try
+    End Function
 
     ''' <summary>
     ''' 关闭连接(测试与退出时使用)

@@ -1,4 +1,4 @@
-' Stand-in for the YOPOYA game server and its web site, which can't be had here.
+' Stand-in for the music world's game server and its web site, which can't be had here.
 ' It speaks IXRAVEL's protocol (main/sub codes, see 002_IXRAVEL/src/clsNet.vb) through the project's own
 ' UDTClient.vb on 127.0.0.1 and serves the web addresses the program uses with HttpListener on 127.0.0.1.
 ' Every answer is computed from its own data file (ServerData\ServerData.xml: members, room tree, MIDI
@@ -37,6 +37,14 @@ Module ServerMain
         Public NATType As Byte
     End Class
 
+    ''' <summary>Console log; a closed console does not stop the server.</summary>
+    Public Sub Log(ByVal text As String)
+        Try
+            Console.WriteLine(Now.ToString("HH:mm:ss") & " " & text)
+        Catch
+        End Try
+    End Sub
+
     Sub Main(ByVal args() As String)
         DataFolder = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ServerData")
         For i As Integer = 0 To args.Length - 2
@@ -51,8 +59,7 @@ Module ServerMain
 
         Udt = New IXRAVEL_UDT.UDTClient(UdtPort)
         ServerWeb.Start()
-        Console.WriteLine("IXRAVELServer (stand-in) UDT 127.0.0.1:" & UdtPort & "  web http://127.0.0.1:" & WebPort & "/  data " & DataFolder)
-        Console.Out.Flush()
+        Log("IXRAVELServer (stand-in) UDT 127.0.0.1:" & UdtPort & "  web http://127.0.0.1:" & WebPort & "/  data " & DataFolder)
 
         Do
             Dim ep As IPEndPoint = Nothing
@@ -63,7 +70,7 @@ Module ServerMain
                     HandleMessage(msg, ep)
                 End SyncLock
             Catch ex As Exception
-                Console.WriteLine(Now.ToString("HH:mm:ss") & " error (" & msg(0) & "," & msg(1) & ") from " & ep.ToString & ": " & ex.Message)
+                Log("error (" & msg(0) & "," & msg(1) & ") from " & ep.ToString & ": " & ex.Message)
             End Try
         Loop
     End Sub
@@ -285,7 +292,7 @@ Module ServerMain
             w.AddU8(s.NATType)
             w.AddStr(ep.ToString)
         End If
-        Console.WriteLine(Now.ToString("HH:mm:ss") & " login " & name & " from " & ep.ToString & " -> " & result)
+        Log("login " & name & " from " & ep.ToString & " -> " & result)
         Send(ep, 2, w)
     End Sub
 

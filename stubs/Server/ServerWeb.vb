@@ -1,4 +1,4 @@
-' Stand-in for the YOPOYA web site (the real one can't be had): serves on http://127.0.0.1:<web port>/ the
+' Stand-in for the music world's web site (the real one can't be had): serves on http://127.0.0.1:<web port>/ the
 ' addresses IXRAVEL uses, computed from ServerData.xml and the files beside it.
 Imports System.IO
 Imports System.Net
@@ -26,7 +26,7 @@ Module ServerWeb
                     Handle(ctx)
                 End SyncLock
             Catch ex As Exception
-                Console.WriteLine(Now.ToString("HH:mm:ss") & " web error " & ctx.Request.Url.ToString & ": " & ex.Message)
+                Log("web error " & ctx.Request.Url.ToString & ": " & ex.Message)
                 Try
                     Reply(ctx, 500, "text/plain", Encoding.UTF8.GetBytes(ex.Message))
                 Catch
@@ -45,34 +45,34 @@ Module ServerWeb
 
     Private Sub Page(ByVal ctx As HttpListenerContext, ByVal title As String, ByVal body As String, Optional ByVal status As Integer = 200)
         Dim html As String = "<!DOCTYPE html><html><head><meta charset=""utf-8""><title>" & H(title) & "</title></head><body><h1>" &
-            H(title) & "</h1>" & body & "<hr><p><a href=""/"">YOPOYA (stand-in)</a></p></body></html>"
+            H(title) & "</h1>" & body & "<hr><p><a href=""/"">stand-in web site</a></p></body></html>"
         Reply(ctx, status, "text/html; charset=utf-8", Encoding.UTF8.GetBytes(html))
     End Sub
 
     Private Function H(ByVal s As String) As String
-        Return WebUtility.HtmlEncode(s & "")
+        Return (s & "").Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;").Replace("""", "&quot;")
     End Function
 
     Private Sub Handle(ByVal ctx As HttpListenerContext)
         Dim req As HttpListenerRequest = ctx.Request
         Dim p As String = req.Url.AbsolutePath
         Dim q As Specialized.NameValueCollection = req.QueryString
-        Console.WriteLine(Now.ToString("HH:mm:ss") & " web " & req.HttpMethod & " " & req.Url.PathAndQuery)
+        Log("web " & req.HttpMethod & " " & req.Url.PathAndQuery)
         Dim parts() As String = p.Trim("/"c).Split("/"c)
 
         If p = "/" Then
-            Page(ctx, "YOPOYA 音乐世界", "<p>会员 " & Members.Count & " 人，MIDI资源 " & MIDIs.Count & " 首，房间 " & AllRooms.Count & " 个。</p>" &
+            Page(ctx, "音乐世界", "<p>会员 " & Members.Count & " 人，MIDI资源 " & MIDIs.Count & " 首，房间 " & AllRooms.Count & " 个。</p>" &
                  "<ul><li><a href=""/MemberInfo/MemberRegister.aspx"">注册</a></li><li><a href=""/MemberInfo/MemberLogin.aspx"">登录/找回密码</a></li>" &
                  "<li><a href=""/Manual/Manual.aspx"">用户手册</a></li></ul>")
         ElseIf p.Equals("/MemberInfo/MemberRegister.aspx", StringComparison.OrdinalIgnoreCase) Then
-            Page(ctx, "注册YOPOYA会员", "<p>已有会员 " & Members.Count & " 人。</p><form method=""post""><p>用户名 <input name=""Name""></p><p>口令 <input name=""Password"" type=""password""></p><p>昵称 <input name=""NickName""></p><p><input type=""submit"" value=""注册""></p></form>")
+            Page(ctx, "注册会员", "<p>已有会员 " & Members.Count & " 人。</p><form method=""post""><p>用户名 <input name=""Name""></p><p>口令 <input name=""Password"" type=""password""></p><p>昵称 <input name=""NickName""></p><p><input type=""submit"" value=""注册""></p></form>")
         ElseIf p.Equals("/MemberInfo/MemberLogin.aspx", StringComparison.OrdinalIgnoreCase) Then
             Page(ctx, "会员登录 / 找回口令", "<form method=""post""><p>用户名 <input name=""Name""></p><p>口令 <input name=""Password"" type=""password""></p><p><input type=""submit"" value=""登录""> <a href=""#"">忘记口令?</a></p></form>")
         ElseIf p.Equals("/MemberInfo/MemberDomain.aspx", StringComparison.OrdinalIgnoreCase) Then
             MemberDomain(ctx, q)
         ElseIf p.Equals("/Manual/Manual.aspx", StringComparison.OrdinalIgnoreCase) Then
             Page(ctx, "IXRAVEL 用户手册", "<ol><li>文件 &gt; 打开MIDI文件，选择要练习的曲子。</li><li>按空格键或工具栏「开始」演奏。</li>" &
-                 "<li>网络 &gt; 登录YOPOYA音乐世界，进入房间与其他会员交流。</li><li>资源 &gt; 网络MIDI资源：下载与上传MIDI（现有 " & MIDIs.Count & " 首）。</li></ol>")
+                 "<li>网络 &gt; 登录音乐世界，进入房间与其他会员交流。</li><li>资源 &gt; 网络MIDI资源：下载与上传MIDI（现有 " & MIDIs.Count & " 首）。</li></ol>")
         ElseIf p.Equals("/ClientPage/ViewMemberRank.aspx", StringComparison.OrdinalIgnoreCase) Then
             MemberRank(ctx, q)
         ElseIf p.Equals("/ClientPage/ViewMIDIReview.aspx", StringComparison.OrdinalIgnoreCase) Then
@@ -126,7 +126,7 @@ Module ServerWeb
     Private Sub MemberDomain(ByVal ctx As HttpListenerContext, ByVal q As Specialized.NameValueCollection)
         Dim m As XElement = LoggedInMember(q)
         If m Is Nothing Then
-            Page(ctx, "会员中心", "<p>请先登录YOPOYA音乐世界。</p>", 403)
+            Page(ctx, "会员中心", "<p>请先登录音乐世界。</p>", 403)
             Exit Sub
         End If
         Dim id As Integer = AI(m, "ID")
