@@ -277,11 +277,13 @@ Public Class frmVoiceSetup
 
         End With
 
-        ' Disposing closes the form and raises Disposed, which releases both audio devices.
+        ' Disposing raises Disposed, which releases both audio devices.
+        Me.Close()
         Me.Dispose()
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnCancel.Click
+        Me.Close()
         Me.Dispose()
     End Sub
 

@@ -216,7 +216,9 @@ Namespace Microsoft.DirectX.DirectSound
                 Do
                     Threading.Thread.Sleep(5)
                     Dim due As Long = CLng(Math.Floor(clock.Elapsed.TotalSeconds * _rate / _align)) * _align
-                    Dim n As Integer = CInt(Math.Min(due - produced, Integer.MaxValue))
+                    ' At most half the ring per step, so two notifications never come at once as they would not
+                    ' from a sound card, even when this thread was held up (it catches up over the next steps).
+                    Dim n As Integer = CInt(Math.Min(due - produced, Math.Max(_align, _data.Length \ 2 \ _align * _align)))
                     If n <= 0 Then Continue Do
                     Dim chunk(n - 1) As Byte
                     Dim got As Integer = 0

@@ -84,18 +84,19 @@ Public Class CaptureAudioDevice
     Public Event NewVoice()
 
     Public Sub Start()
+        ' The buffer is made here, not on the capture thread, so a Stop or Dispose right after Start finds it.
+        _captureBuffer = New CaptureBuffer(captureDescription, _capture)
+        CreateNotifyPositions()
         Dim th As New Thread(AddressOf Capture)
+        ' After Stop or Dispose no notification comes, so the thread stays in WaitOne; it must not keep the process alive.
+        th.IsBackground = True
         th.Start()
     End Sub
 
     'this function runs in its own thread.
-    'It sets the buffer positions to be notified at.
     'This is the heart of the recording mechanism. 
     Private Sub Capture()
         Try
-            _captureBuffer = New CaptureBuffer(captureDescription, _capture)
-
-            CreateNotifyPositions()
             ' One chunk is half the buffer. For example, bufferSize 8820 gives 4410 bytes, which
             ' is 0.1 s at 44100 bytes per second.
             Dim fullsize As Integer = CInt(bufferSize / 2)
