@@ -430,6 +430,7 @@ Public Class clsMIDIFileInfo
                         .Time1 = TimeSignature.Time1
                         .Time2 = TimeSignature.Time2
                         .KeySignature = KeySignature
+                        .ChordInBar = New stucChordInBar() {}
                     End With
                     BarLineIDTemp += 1
                     BarLineStarted = True
@@ -460,6 +461,7 @@ Public Class clsMIDIFileInfo
                                 .StartTime = GetStartTimeFromStartTick(TickStart)
                                 .Tempo = Tempo
                                 .KeySignature = KeySignature
+                                .ChordInBar = New stucChordInBar() {}
                                 If _MIDIInfo.BarLine(_MIDIInfo.BarLine.Length - 2).Time1 <> TimeSignature.Time1 Or _MIDIInfo.BarLine(_MIDIInfo.BarLine.Length - 2).Time2 <> TimeSignature.Time2 Then
                                     .Time1 = TimeSignature.Time1
                                     .Time2 = TimeSignature.Time2
