@@ -621,6 +621,8 @@ Public Class clsLocalMIDIFileXML
           dsDataSetup = ReadXmlFileToDataSet(strLocalMIDIXMLFile)
         Else
           dsDataSetup.Tables("LocalMIDIPath").Rows.Remove(drRow)
+          ' Written at once, or the next folder's re-read would bring the row back.
+          WriteXmlFileFromDataSet(strLocalMIDIXMLFile, dsDataSetup)
         End If
       Next
       For intRowIndex = dsDataSetup.Tables("LocalMIDIFile").Rows.Count - 1 To 0 Step -1

@@ -359,10 +359,10 @@ Public Class clsMIDIPlayer
                     End If
                 Next
 
-                ' This uses the same condition as the loop above, so playEventID always ends equal
-                ' to showEventID.
+                ' The play cursor starts at the first event not yet due, so events before the new
+                ' position are not played again.
                 For EventIndex = 0 To IXRAVELMidiInfo.MidiInfo.TrackInfo(TrackIndex).EventInfo.Length - 1
-                    If (IXRAVELMidiInfo.MidiInfo.TrackInfo(TrackIndex).EventInfo(EventIndex).StartTime + MidiPlayer.ShowToPlayTime) >= (MidiPlayer.TickNum / MidiPlayer.PlaySpeedParameter) Then
+                    If IXRAVELMidiInfo.MidiInfo.TrackInfo(TrackIndex).EventInfo(EventIndex).StartTime >= (MidiPlayer.TickNum / MidiPlayer.PlaySpeedParameter) Then
                         IXRAVELMidiInfo.MidiInfo.TrackInfo(TrackIndex).playEventID = EventIndex
 
                         Exit For

@@ -376,8 +376,9 @@ Partial Public Class frmDownloadMIDI
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
-        ' Dispose rather than Close, because the Disposed handler is what stops playback and
+        ' Dispose as well as Close, because the Disposed handler is what stops playback and
         ' reopens the instrument.
+        Close()
         Dispose()
     End Sub
 

@@ -2,6 +2,9 @@ Imports System.IO
 Public Class frmLocalMIDIResource
     Private MIDIFileMenu As New ContextMenuStrip '右键菜单
     Private MIDIFileAPIPlayer As New clsMIDIFileAPIPlayer
+    ' Read when the form is made, before it turns modal: under Mono the main window's menu reads
+    ' as disabled while a modal dialog is up.
+    Private bolFileMenuEnabled As Boolean = _frmMain.ms.Items("FileMenu").Enabled
     ''' <summary>
     ''' Playback is stopped before the general instrument is reopened. The reopen pairs with the
     ''' Close at the end of Load. This runs whenever the form is disposed, including after a song is
@@ -70,7 +73,7 @@ Public Class frmLocalMIDIResource
         MIDIFileMenu.Items.Add(OpenMIDIFileMenu)
         ' Opening a song follows the main window's File menu, so it is blocked whenever that menu
         ' is disabled.
-        If _frmMain.ms.Items("FileMenu").Enabled = True Then
+        If bolFileMenuEnabled = True Then
             CType(OpenMIDIFileMenu, ToolStripMenuItem).Enabled = True
         Else
             CType(OpenMIDIFileMenu, ToolStripMenuItem).Enabled = False
@@ -106,6 +109,7 @@ Public Class frmLocalMIDIResource
         _frmMusicWorld.Hide()
         _frmMain.OpenMIDI(strMIDIFile)
         ' Disposing runs the Disposed handler, which stops the preview and reopens the instrument.
+        Close()
         Dispose() '关闭当前窗口
 
     End Sub
@@ -381,6 +385,7 @@ Public Class frmLocalMIDIResource
         End If
 
 
+        dgvMIDIInfo.AutoResizeColumns()
         dgvMIDIInfo.AutoResizeRows()
         ' Shows how many songs passed the filters, not how many are stored.
         lblMIDIFileNum.Text = "MIDI文件数：" & drMIDIFile.Length
@@ -414,6 +419,7 @@ Public Class frmLocalMIDIResource
     End Sub
 
     Private Sub btnExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExit.Click
+        Close()
         Dispose()
     End Sub
 

@@ -24,20 +24,26 @@ Public Class frmLoginNet
             IXRAVELNet.LoginServer(txtUserID.Text, txtPassword.Text)
         End If
 
+        Me.Close()
+        Me.Close()
         Me.Dispose()
 
     End Sub
 
     Private Sub llblApplyUserID_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles llblApplyUserID.LinkClicked
 
-        Process.Start("http://" & IXRAVELNet.WebServer & "/MemberInfo/MemberRegister.aspx")
+        Shell("explorer " & "http://" & IXRAVELNet.WebServer & "/MemberInfo/MemberRegister.aspx", AppWinStyle.NormalFocus)
+        Me.Close()
+        Me.Close()
         Me.Dispose()
 
     End Sub
 
     Private Sub llblForgetPassword_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles llblForgetPassword.LinkClicked
 
-        Process.Start("http://" & IXRAVELNet.WebServer & "/MemberInfo/MemberLogin.aspx")
+        Shell("explorer " & "http://" & IXRAVELNet.WebServer & "/MemberInfo/MemberLogin.aspx", AppWinStyle.NormalFocus)
+        Me.Close()
+        Me.Close()
         Me.Dispose()
 
     End Sub

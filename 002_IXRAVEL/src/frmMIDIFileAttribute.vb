@@ -112,6 +112,7 @@ Public Class frmMIDIFileAttribute
 
     Private Sub btnConfirm_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnConfirm.Click
         ' This disposes the form, so the caller cannot show the same instance again.
+        Me.Close()
         Me.Dispose()
     End Sub
 

@@ -162,6 +162,7 @@ Partial Public Class frmMIDIPlayer
         tsTop.Items(4).Name = "SetAtoB"
 
         tspTop.Join(tsTop)
+        tsTop.Size = tsTop.PreferredSize ' Mono 不会让已并入面板的工具条随按钮变宽
 
         tsTop.Items("StartPlayMIDI").Enabled = False
         tsTop.Items("StopPlayMIDI").Enabled = False

@@ -408,7 +408,7 @@ Partial Public Class frmMIDIPlayer
         ' The index is the MIDI note minus 21, so 88 slots cover notes 21 to 108, and index 39 is
         ' note 60. Preserve keeps existing entries.
         ReDim Preserve arrayNoteKeyInfo(87)
-        For y = 0 To 86
+        For y = 0 To 87
             ' The stored x sits two pixels left of the key control, one pixel further left than
             ' the guide lines drawn above.
             arrayNoteKeyInfo(y).x = panKey.Controls("Note" & (y + 21)).Left - 2

@@ -266,7 +266,7 @@ Public Class frmMain
         End With
 
         Dim intLast As Integer
-        intLast = IXRAVELMidiInfo.MIDIFile.LastIndexOf("\")
+        intLast = IXRAVELMidiInfo.MIDIFile.LastIndexOfAny("\/".ToCharArray)
 
         Dim strFileTitle As String
         strFileTitle = IXRAVELMidiInfo.MIDIFile.Substring(intLast + 1)
@@ -292,8 +292,8 @@ Public Class frmMain
     ''' <summary>
     ''' True when the track holds a controller event on this channel for controller 40 hex, the MIDI
     ''' sustain pedal, with a nonzero value. Events are hex strings, and only 6-character ones
-    ''' (status byte plus two data bytes) are checked. The channel is written with CStr, so it is
-    ''' decimal text.
+    ''' (status byte plus two data bytes) are checked. The channel is written in hex, as in the
+    ''' status byte.
     ''' </summary>
     Private Function HaveDamperPedal(ByVal intTrackID As Integer, ByVal intChannel As Integer) As Boolean
 
@@ -301,7 +301,7 @@ Public Class frmMain
 
             For intEvent As Integer = 0 To .TrackInfo(intTrackID).EventInfo.Length - 1
                 If .TrackInfo(intTrackID).EventInfo(intEvent).MIDIevent.Length = 6 Then
-                    If .TrackInfo(intTrackID).EventInfo(intEvent).MIDIevent.Substring(0, 4) = "B" & CStr(intChannel) & "40" And CInt("&H" & .TrackInfo(intTrackID).EventInfo(intEvent).MIDIevent.Substring(4, 2)) > 0 Then
+                    If .TrackInfo(intTrackID).EventInfo(intEvent).MIDIevent.Substring(0, 4) = "B" & Hex(intChannel) & "40" And CInt("&H" & .TrackInfo(intTrackID).EventInfo(intEvent).MIDIevent.Substring(4, 2)) > 0 Then
                         Return True
                     End If
                 End If
@@ -909,9 +909,7 @@ EndLoop:
         MIDIResourcesMenu.DropDownItems.Add(NetMIDIResourcesMenu)
 
         Dim DownloadMIDIMenu As New System.Windows.Forms.ToolStripMenuItem("下载 MIDI", Nothing, AddressOf DownloadMIDIMenu_Click)
-        ' Key lookups in ToolStripItemCollection ignore case, so "DownloadMIDIMenu" in
-        ' MIDIResourcesMenu_Opening finds this item.
-        DownloadMIDIMenu.Name = "DownLoadMIDIMenu"
+        DownloadMIDIMenu.Name = "DownloadMIDIMenu"
         DownloadMIDIMenu.Image = Image.FromStream(GetEmbeddedResource("IXRAVEL.Download.png"))
         NetMIDIResourcesMenu.DropDownItems.Add(DownloadMIDIMenu)
 
@@ -1112,7 +1110,7 @@ EndLoop:
     Private Sub ManualMenu_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim strHomepage As String
 
-        strHomepage = """http://" & IXRAVELNet.WebServer & "/Manual/Manual.aspx"
+        strHomepage = """http://" & IXRAVELNet.WebServer & "/Manual/Manual.aspx"""
 
         Shell("explorer  " & strHomepage, AppWinStyle.NormalFocus)
     End Sub
@@ -1120,7 +1118,7 @@ EndLoop:
     Private Sub IXRAVELSiteMenu_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim strHomepage As String
 
-        strHomepage = """http://" & IXRAVELNet.WebServer
+        strHomepage = """http://" & IXRAVELNet.WebServer & """"
 
         Shell("explorer  " & strHomepage, AppWinStyle.NormalFocus)
     End Sub

@@ -55,6 +55,7 @@ Public Class frmManageLocalMIDIPath
 
         dgvLocalMIDIPath.DataSource = DataSet.Tables("LocalMIDIPath")
         Me.dgvLocalMIDIPath.Columns("LocalMIDIPathName").AutoSizeMode = DataGridViewAutoSizeColumnMode.AllCells
+        Me.dgvLocalMIDIPath.AutoResizeColumns()
         DataSet.Dispose()
     End Sub
 
@@ -121,6 +122,7 @@ Public Class frmManageLocalMIDIPath
 
 
     Private Sub btnExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExit.Click
+        Me.Close()
         Me.Dispose()
     End Sub
 

@@ -115,6 +115,7 @@ Public Class frmRoomAttribute
     Private Sub btnExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExit.Click
 
         ' Enter also lands here, since btnExit is the AcceptButton.
+        Me.Close()
         Me.Dispose()
 
     End Sub

@@ -137,7 +137,7 @@ Public Class frmShowScore
 
             End If
         End If
-        Me.Dispose()
+        Me.Close()
 
     End Sub
 End Class

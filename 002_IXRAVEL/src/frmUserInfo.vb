@@ -122,6 +122,7 @@ Public Class frmUserInfo
     End Sub
 
     Private Sub btnExit_Click(sender As System.Object, e As System.EventArgs) Handles btnExit.Click
+        Me.Close()
         Me.Dispose()
     End Sub
 

@@ -11,6 +11,7 @@ Public Class frmViewMIDIScoreRankInfo
   End Sub
 
   Private Sub btnExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExit.Click
+    Me.Close()
     Me.Dispose()
   End Sub
 

@@ -9,6 +9,7 @@ Public Class frmViewMemberRank
   End Sub
 
   Private Sub btnExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExit.Click
+    Me.Close()
     Me.Dispose()
   End Sub
 

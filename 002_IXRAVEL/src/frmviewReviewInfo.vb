@@ -12,6 +12,7 @@ Public Class frmviewReviewInfo
   End Sub
 
   Private Sub btnExit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnExit.Click
+    Me.Close()
     Me.Dispose()
   End Sub
 

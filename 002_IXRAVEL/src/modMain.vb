@@ -165,7 +165,7 @@ Module modMain
         NetExitApplication()
         System.Threading.Thread.Sleep(3000)
         If _frmMain.bolUpdateClient Then
-            Shell(System.IO.Path.GetDirectoryName(Application.ExecutablePath) & "\Update.exe", AppWinStyle.NormalFocus)
+            Shell(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(Application.ExecutablePath), "Update.exe"), AppWinStyle.NormalFocus)
         End If
         End
     End Sub
@@ -203,7 +203,7 @@ Module modMain
             End Try
             verOldVersion = Reflection.Assembly.GetExecutingAssembly.GetName.Version
             If verNewVersion > verOldVersion Then
-                Shell(System.IO.Path.GetDirectoryName(Application.ExecutablePath) & "\Update.exe", AppWinStyle.NormalFocus)
+                Shell(System.IO.Path.Combine(System.IO.Path.GetDirectoryName(Application.ExecutablePath), "Update.exe"), AppWinStyle.NormalFocus)
                 End
             Else
                 Kill(strPath & "\Update\IXRAVEL.exe")
@@ -231,7 +231,7 @@ Module modMain
         MidiPlayer.PositionB = _frmMIDIPlayer.trkbarPosition.SegmentEnd
         MidiPlayer.TickNum = _frmMIDIPlayer.trkbarPosition.Value
         _frmMIDIPlayer.ShowStaticNote()
-        If MidiPlayer.PlaySpeedParameter > 0.1 Then
+        If Format(MidiPlayer.PlaySpeedParameter, "0.#") > 0.1 Then
             DirectCast(DirectCast(_frmMain.ms.Items("ControlMenu"), ToolStripMenuItem).DropDownItems("PlaySpeedMenu"), ToolStripMenuItem).DropDownItems("PlaySpeedQuick").Enabled = True
         Else
             DirectCast(DirectCast(_frmMain.ms.Items("ControlMenu"), ToolStripMenuItem).DropDownItems("PlaySpeedMenu"), ToolStripMenuItem).DropDownItems("PlaySpeedQuick").Enabled = False
@@ -653,14 +653,21 @@ Module modMain
 
     Public Sub IXRAVELNet_ReceivedP2PText(ReceivedP2PTextInfo As clsNet.strucReceivedP2PTextInfo) Handles IXRAVELNet.ReceivedP2PText
         Dim strMemberNickName As String = GetMemberNickName(ReceivedP2PTextInfo.SenderMemberID)
-        Dim strList As String = GetControlProperty(_frmMusicWorld, _frmMusicWorld.rtxtList, "rtf")
-        If strList = "" Then
-            strList = CreatTextAsRtf(strMemberNickName & "(" & ReceivedP2PTextInfo.SenderMemberID & ")  " & ReceivedP2PTextInfo.ReceivedTime & vbCrLf, New Font("宋体", 9), Color.Blue, Nothing)
-        Else
-            strList = InsertTextAsRtf(strList, strMemberNickName & "(" & ReceivedP2PTextInfo.SenderMemberID & ")  " & ReceivedP2PTextInfo.ReceivedTime & vbCrLf, New Font("宋体", 9), Color.Blue, Nothing)
-        End If
-        strList = InsertRtfAsRtf(strList, ReceivedP2PTextInfo.ReceivedText)
-        SetControlProperty(_frmMusicWorld, _frmMusicWorld.rtxtList, "rtf", strList)
+        ' Mono's RichTextBox writes its own RTF (no \viewkind4, LF line ends, CJK lost), which the
+        ' modRTF merge can't read back, and its SelectedRtf misplaces text, so the history gets the
+        ' blue name line and the message's plain text appended.
+        Dim rtxMessage As New RichTextBox
+        rtxMessage.Rtf = ReceivedP2PTextInfo.ReceivedText
+        With _frmMusicWorld.rtxtList
+            Dim intStart As Integer = .TextLength
+            Dim strTitle As String = strMemberNickName & "(" & ReceivedP2PTextInfo.SenderMemberID & ")  " & ReceivedP2PTextInfo.ReceivedTime
+            .AppendText(strTitle & vbCrLf)
+            .Select(intStart, strTitle.Length)
+            .SelectionFont = New Font("宋体", 9)
+            .SelectionColor = Color.Blue
+            .SelectionStart = .TextLength
+            .AppendText(rtxMessage.Text & vbCrLf)
+        End With
         If Not ReceivedP2PTextInfo.SenderMemberID = IXRAVELNet.MusicWorld.CurrentUserInfo.MemberID Then
             Dim rtx As New RichTextBox
             rtx.Rtf = ReceivedP2PTextInfo.ReceivedText
@@ -775,7 +782,7 @@ Module modMain
             If DirAndMd(strUserPortraitLocalPath, strUserPortraitLocalFileName) = "" Then
                 Try
                     My.Computer.Network.DownloadFile(strUserPortraitRemotePath & "/" & strUserPortraitRemoteFileName, strUserPortraitLocalPath & "\" & strUserPortraitLocalFileName)
-                    Return Image.FromFile(strUserPortraitLocalPath & "\" & strUserPortraitLocalFileName)
+                    Return Image.FromStream(System.IO.File.OpenRead(strUserPortraitLocalPath & "\" & strUserPortraitLocalFileName))
                 Catch ex As Exception
                     If IXRAVELNet.MusicWorld.UserInfo(intUserArrayID).Sex Then
                         Return Image.FromStream(GetEmbeddedResource("IXRAVEL.Boy.png"))
@@ -785,7 +792,7 @@ Module modMain
                 End Try
             Else
                 Try
-                    Return Image.FromFile(strUserPortraitLocalPath & "\" & strUserPortraitLocalFileName)
+                    Return Image.FromStream(System.IO.File.OpenRead(strUserPortraitLocalPath & "\" & strUserPortraitLocalFileName))
                 Catch ex As Exception
                     Kill(strUserPortraitLocalPath & "\" & strUserPortraitLocalFileName)
                     If IXRAVELNet.MusicWorld.UserInfo(intUserArrayID).Sex Then

@@ -1284,7 +1284,10 @@ static int mci_open(char **tok, int n, char *ret, UINT len)
 {
     if (n < 2)
         return MCIERR_MISSING_PARAMETER;
-    const char *file = tok[1];
+    char *file = tok[1];
+    for (char *c = file; *c; c++)      /* Windows path separators, as the program writes them */
+        if (*c == '\\')
+            *c = '/';
     const char *alias = file;
     for (int i = 2; i < n; i++) {
         if (strcasecmp(tok[i], "alias") == 0 || strcasecmp(tok[i], "type") == 0) {

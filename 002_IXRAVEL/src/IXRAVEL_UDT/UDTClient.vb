@@ -542,7 +542,7 @@ SendPack:
                                         Next
                                         '收到ACK后移除发送缓存中的包
                                         For i As Integer = 0 To .SendBuffer.Buffer.Count - 1
-                                            If .SendBuffer.Buffer.Item(i).PackID = uint32PackID Then
+                                            If .SendBuffer.Buffer.Item(i).PackID = uint32PackID And .SendBuffer.Buffer.Item(i).InWindow Then
                                                 Do While .SendBuffer.Locked = True
                                                     Thread.Sleep(1)
                                                 Loop
