@@ -471,12 +471,8 @@ Public Class frmMusicWorld
     ''' </summary>
     Private Sub CreattViewUserInfoImageList()
         Dim imgList As New ImageList
-        Dim strKeys() As String = {"Null", "Collapse", "Expand", "RoomManager", "RoomMasterAgent", "RoomMaster", "RoomMic", "RoomMIDI"}
-        Dim strMarks() As String = {"", "+", "-", "管", "代", "主", "麦", "键"}
-        For i As Integer = 0 To strKeys.Length - 1
-            Dim bmpMark As New Bitmap(16, 16)
-            Graphics.FromImage(bmpMark).DrawString(strMarks(i), New Font("宋体", 9), Brushes.DarkRed, -1, 1)
-            imgList.Images.Add(strKeys(i), bmpMark)
+        For Each strKey As String In New String() {"Null", "Collapse", "Expand", "RoomManager", "RoomMasterAgent", "RoomMaster", "RoomMic", "RoomMIDI"}
+            imgList.Images.Add(strKey, New Bitmap(16, 16))
         Next
         tViewUserInfo.ImageList = imgList
         tViewUserInfo.StateImageList = imgList
