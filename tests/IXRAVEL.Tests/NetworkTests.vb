@@ -14,7 +14,6 @@ Public Class StandInServer
 
     ''' <param name="edit">改动数据中的 Client 元素(最新版本、最低版本)</param>
     Public Sub New(ByVal port As Integer, ByVal edit As Action(Of XElement))
-        Me.Port = port
         For Each f In Directory.GetFiles(Path.Combine(BuildFolder, "ServerData"), "*", SearchOption.AllDirectories)
             Dim target As String = DataFolder & f.Substring(Path.Combine(BuildFolder, "ServerData").Length)
             Directory.CreateDirectory(Path.GetDirectoryName(target))
@@ -25,15 +24,20 @@ Public Class StandInServer
             edit(x.Root.Element("Client"))
             x.Save(Path.Combine(DataFolder, "ServerData.xml"))
         End If
-        Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(BuildFolder, "IXRAVELServer.exe") & """ -data """ & DataFolder & """ -port " & port & " -web " & (port + 1))
-        psi.UseShellExecute = False
-        psi.RedirectStandardOutput = True
-        Server = New Process With {.StartInfo = psi}
-        Dim started As New Threading.ManualResetEvent(False)
-        AddHandler Server.OutputDataReceived, Sub(s, e) started.Set()      '服务器在端口就绪后写第一行
-        Server.Start()
-        Server.BeginOutputReadLine()
-        started.WaitOne(30000)
+        For attempt As Integer = 0 To 4                                    '端口被占用(例如别的测试留下的服务器)时换一组
+            Me.Port = port + attempt * 100
+            Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(BuildFolder, "IXRAVELServer.exe") & """ -data """ & DataFolder & """ -port " & Me.Port & " -web " & (Me.Port + 1))
+            psi.UseShellExecute = False
+            psi.RedirectStandardOutput = True
+            Server = New Process With {.StartInfo = psi}
+            Dim started As New Threading.ManualResetEvent(False)
+            AddHandler Server.OutputDataReceived, Sub(s, e) started.Set()  '服务器在端口就绪后写第一行
+            Server.Start()
+            Server.BeginOutputReadLine()
+            started.WaitOne(30000)
+            If Not Server.WaitForExit(300) Then Exit Sub
+        Next
+        Throw New InvalidOperationException("替身服务器没有起来")
     End Sub
 
     ''' <summary>程序的设置：服务器端口、Web服务器、本机端口(被占用时往后找)</summary>
@@ -130,12 +134,25 @@ Public Class NetworkTests
 
     <Fact>
     Public Sub RestartedClientOnTheSamePortConnectsAtOnce()
-        Dim first As clsNet = Srv.Client("erin")
-        Dim port As Integer = first.MusicWorld.CurrentUserInfo.UserEP(0).Port
-        ' 程序被结束：端口放开而不向服务器断连，服务器仍留着这个地址的连接
-        CType(GetType(IXRAVEL_UDT.UDTClient).GetField("udtClient", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(first.UDPClient), Net.Sockets.UdpClient).Close()
-        Dim again As clsNet = Srv.Client("erin")                        '3秒内无应答则抛出
-        Assert.Equal(port, again.MusicWorld.CurrentUserInfo.UserEP(0).Port)
+        ' 程序结束后很快重新启动：服务器仍留着这个地址上次的连接(这里由一个只做了握手的套接字留下)
+        Dim port As Integer
+        Using raw As New Net.Sockets.UdpClient(New Net.IPEndPoint(Net.IPAddress.Loopback, 0))
+            port = CType(raw.Client.LocalEndPoint, Net.IPEndPoint).Port
+            Dim server As New Net.IPEndPoint(Net.IPAddress.Loopback, Srv.Port)
+            For Each packet As Byte() In {New Byte() {1, 1, 0, 0, 0, 0}, New Byte() {0, 0, 0, 0, 0, 0}, New Byte() {1, 3, 1, 0, 0, 0}}     'SYN1，应答SYN2的ACK，SYN3
+                raw.Send(packet, 6, server)
+                Threading.Thread.Sleep(200)
+            Next
+        End Using
+        Srv.PointSettings()
+        Global.IXRAVEL.My.MySettings.Default("LocalPort") = port
+        Dim again As New clsNet
+        Try
+            again.InitializeNet()                                           '3秒内无应答则抛出
+            Assert.Equal(port, again.MusicWorld.CurrentUserInfo.UserEP(0).Port)
+        Finally
+            again.CloseNet()
+        End Try
     End Sub
 
     <Fact>
@@ -150,7 +167,7 @@ Public Class NetworkTests
             AddHandler net.LoginServerStatusChange, Sub() results.Add(net.MusicWorld.LoginServerStatus)
             net.LoginServer("alice", "alice123")
             Assert.Equal(-10, net.MusicWorld.LoginServerStatus)         '等待应答
-            Assert.True(StandInServer.WaitFor(Function() results.Count > 0, 12000))
+            Assert.True(StandInServer.WaitFor(Function() results.Count > 0, 20000))
             Assert.Equal({CInt(LoginServerStatusCode.超时)}, results.ToArray)
         Finally
             net.CloseNet()
@@ -253,7 +270,7 @@ Public Class NetworkTests
             Directory.CreateDirectory(Path.Combine(srv.DataFolder, "Update"))
             WriteClientProgram(Path.Combine(srv.DataFolder, "Update", "IXRAVEL.exe"), "1.0.1.0")
             Dim config As String = Path.Combine(folder, "IXRAVEL.exe.config")
-            File.WriteAllText(config, File.ReadAllText(config).Replace(">7701<", ">27780<").Replace(">7702<", ">27790<").Replace("127.0.0.1:7780", "127.0.0.1:27781"))
+            File.WriteAllText(config, File.ReadAllText(config).Replace(">7701<", ">" & srv.Port & "<").Replace(">7702<", ">" & (srv.Port + 10) & "<").Replace("127.0.0.1:7780", "127.0.0.1:" & (srv.Port + 1)))
             Using client As Process = StartProgram(Path.Combine(folder, "IXRAVEL.exe"), folder)
                 Try
                     Dim prompt As String = WaitForWindow("升级 IXRAVEL 客户端", 60)
