@@ -816,7 +816,7 @@ Public Class clsMIDIFileInfo
                             For j As Integer = 0 To StringTemp.Length - 1
                                 StringTemp(j) = arrayTrk(StartPoint + j)
                             Next
-                            NoteDissected(NoteDissected.Length - 1).desc = CStringToVBString(System.Text.Encoding.Default.GetString(StringTemp))
+                            NoteDissected(NoteDissected.Length - 1).desc = CStringToVBString(System.Text.Encoding.GetEncoding(936).GetString(StringTemp))
                             i = EndPoint - 1
                             If _MIDIInfo.TrackInfo(TrackID).Title = "" Then
                                 _MIDIInfo.TrackInfo(TrackID).Title = NoteDissected(NoteDissected.Length - 1).desc

@@ -317,10 +317,10 @@ Partial Public Class frmMIDIPlayer
         '显示音符
         For i = 0 To info.TrackInfo.Length - 1
             For j = 0 To info.TrackInfo(i).EventInfo.Length - 1
-                ' An event is on screen from ShowToPlayTime before its start until StartTime +
-                ' EndTime. The current song time is TickNum / PlaySpeedParameter.
+                ' An event is on screen from ShowToPlayTime before its start until its NoteOffTime.
+                ' The current song time is TickNum / PlaySpeedParameter.
                 If info.TrackInfo(i).EventInfo(j).StartTime - MidiPlayer.ShowToPlayTime <= MidiPlayer.TickNum / MidiPlayer.PlaySpeedParameter And _
-                  info.TrackInfo(i).EventInfo(j).StartTime + info.TrackInfo(i).EventInfo(j).EndTime >= MidiPlayer.TickNum / MidiPlayer.PlaySpeedParameter Then
+                  info.TrackInfo(i).EventInfo(j).NoteOffTime >= MidiPlayer.TickNum / MidiPlayer.PlaySpeedParameter Then
                     If info.TrackInfo(i).Type > 0 Then
                         ' usedChannel covers channels 0 to 15. Any higher channel ID is never
                         ' shown.

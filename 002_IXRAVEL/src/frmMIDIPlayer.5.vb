@@ -10,8 +10,8 @@ Partial Public Class frmMIDIPlayer
         ' Fingerings can only be edited while playback is idle or paused. During playback the
         ' handler leaves the menu and FingerSprite as they are.
         If MidiPlayer.PlayStatus = MidiPlayStatus.Stopped Or MidiPlayer.PlayStatus = MidiPlayStatus.Paused Then
-            Dim intMouseX As Integer = MousePosition.X - pbxMain.Left '鼠标的坐标
-            Dim intMouseY As Integer = MousePosition.Y - pbxMain.Top - 76
+            Dim intMouseX As Integer = pbxMain.PointToClient(MousePosition).X '鼠标的坐标
+            Dim intMouseY As Integer = pbxMain.PointToClient(MousePosition).Y
             For ayrint0 As Integer = 0 To arraySprite.Length - 1
                 If arraySprite(ayrint0).show Then
                     ' Hit test. position.Y is the sprite's bottom edge, since the sprite spans

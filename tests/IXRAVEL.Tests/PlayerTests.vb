@@ -87,7 +87,12 @@ Friend Module Player
                   End Function)
         Dim text As String = If(read Is Nothing, "", Ui(Function() read(scores.Last())))
         Do While scores.Length > 0
-            Ui(Sub() CType(scores.Last(), IXRAVEL.frmShowScore).btnConfirm.PerformClick())
+            Ui(Sub()
+                   With CType(scores.Last(), IXRAVEL.frmShowScore)
+                       .cbxUploadHighestScore.Checked = False   ' 上传要登录服务器，不在这里
+                       .btnConfirm.PerformClick()
+                   End With
+               End Sub)
             Threading.Thread.Sleep(300)
             scores = Ui(Function() Application.OpenForms.Cast(Of Form).Where(Function(f) TypeOf f Is IXRAVEL.frmShowScore AndAlso f.Visible).ToArray())
         Loop
