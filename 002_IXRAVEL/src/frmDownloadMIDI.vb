@@ -426,7 +426,9 @@ Partial Public Class frmDownloadMIDI
         Dim intCurrentMIDIFileResourceID As Integer
 
         strServerPath = "http://" & IXRAVELNet.WebServer & "/data/MIDIResourcesData/" & Format(DateCreatTime, "yyyy") & "/" & Format(DateCreatTime, "MM") & "/" & Format(DateCreatTime, "dd")
-        strMyMusic = Path.GetDirectoryName(Application.ExecutablePath) & "\MIDI\" & intLevel & "级"
+        ' Built with Path.Combine, as Path.GetDirectoryName gives it back when the library folder
+        ' is stored, so the folder is found again on the next download.
+        strMyMusic = Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), "MIDI", intLevel & "级")
         strServerFileName = intMIDIID & ".mid"
         ' Local name is the sanitized title plus the ID, e.g. "A/B" with ID 42 becomes
         ' "A_B(42).mid" in the "<level>级" folder beside the executable.
@@ -459,7 +461,7 @@ Partial Public Class frmDownloadMIDI
         End Try
         ' The download is reported to the server only after the file arrived.
         SaveDownloadMIDIResourceInfo(intMIDIID, IXRAVELNet.MusicWorld.CurrentUserInfo.MemberID)
-        DownloadMIDIFileOperate = strMyMusic & "\" & strFileName
+        DownloadMIDIFileOperate = Path.Combine(strMyMusic, strFileName)
 
     End Function
 

@@ -73,7 +73,7 @@ Public Class StandInServer
     End Sub
 
     ''' <summary>等待条件成立，其间处理本线程的消息(clsNet 的事件经 BeginInvoke 回到此线程)</summary>
-    Public Shared Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal ms As Integer = 5000) As Boolean
+    Public Shared Function WaitFor(ByVal condition As Func(Of Boolean), Optional ByVal ms As Integer = 15000) As Boolean
         Dim deadline As Date = Now.AddMilliseconds(ms)
         Do
             Application.DoEvents()

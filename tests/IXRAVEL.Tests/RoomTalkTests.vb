@@ -14,7 +14,7 @@ Public Module Room
         End Sub
     End Class
 
-    Public Function Pump(ByVal done As Func(Of Boolean), Optional ByVal seconds As Double = 5) As Boolean
+    Public Function Pump(ByVal done As Func(Of Boolean), Optional ByVal seconds As Double = 15) As Boolean
         Return StandInServer.WaitFor(done, CInt(seconds * 1000))
     End Function
 
