@@ -79,13 +79,14 @@ Public Class RoomTalkTests
         Return GetType(frmMusicWorld).GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance)
     End Function
 
-    ''' <summary>J27：在窗体上输入并按“发送”，对方收到带发送者的文本；对方发来的带名字与时间进历史。</summary>
+    ''' <summary>J27：在窗体上输入并按“发送”，对方收到带发送者的文本；双方的文本带名字与时间进历史，对方的也进状态栏。</summary>
     <Fact>
     Public Sub ChatSentFromTheRoomWindowReachesTheOtherAndBothHistories()
         Dim alice As clsNet = Nothing, bob As clsNet = Nothing
-        Dim saved As String = strMemberInfoXMLFile
+        Dim saved As String = strMemberInfoXMLFile, form As frmMusicWorld = _frmMusicWorld
         strMemberInfoXMLFile = TempFile("MemberInfo.dat")
-        If _frmMain.ms.Items("NetMenu") Is Nothing Then _frmMain.Show()
+        _frmMusicWorld = New frmMusicWorld
+        If _frmMain.ms.Items("NetMenu") Is Nothing Then _frmMain.Show()      ' 状态栏在主窗口 Load 时建
         Try
             alice = Srv.Client("alice")
             StandInServer.AsProgramClient(alice,
@@ -120,7 +121,8 @@ Public Class RoomTalkTests
                 End Sub)
         Finally
             Leave(bob, alice)
-            _frmMusicWorld.Hide()
+            _frmMusicWorld.Dispose()
+            _frmMusicWorld = form
             _frmMain.Hide()
             strMemberInfoXMLFile = saved
         End Try
@@ -137,10 +139,12 @@ Public Class RoomTalkTests
                 .CurrentUserInfo.RoomID = 101
                 .UserInfo = {New clsNet.strucUserInfo With {.MemberID = 10001, .NickName = "爱丽丝"}}
             End With
-            form.Show()
-            FormMethod("CtrlEnterSend").Invoke(form, {Nothing, EventArgs.Empty})
-            form.lbl_Click(form.lblBold, EventArgs.Empty)
-            form.cbxFontSize.SelectedItem = 12
+            Dim first As New frmMusicWorld
+            first.Show()
+            FormMethod("CtrlEnterSend").Invoke(first, {Nothing, EventArgs.Empty})
+            first.lbl_Click(first.lblBold, EventArgs.Empty)
+            first.cbxFontSize.SelectedItem = 12
+            first.Dispose()
             ' 下次登录：新的窗体，发送键回到默认，再由 modMain 读 MemberInfo.dat
             _frmMusicWorld = New frmMusicWorld
             _frmMusicWorld.Show()
@@ -159,7 +163,6 @@ Public Class RoomTalkTests
         Finally
             If _frmMusicWorld IsNot form Then _frmMusicWorld.Dispose()
             _frmMusicWorld = form
-            form.Hide()
             IXRAVELNet.MusicWorld = New clsNet.strucMusicWorld
             strMemberInfoXMLFile = saved
         End Try
