@@ -250,30 +250,33 @@ Partial Public Class frmMIDIPlayer
 
         If LockTimerShow = False Then
             LockTimerShow = True
+            Try
 
-            RenderNote()
+                RenderNote()
 
-            Select Case MidiPlayer.PlayStatus
-                Case MidiPlayStatus.Playing
-                    ' Beyond Maximum the bar is left where it is, so its value stays in range.
-                    If MidiPlayer.TickNum <= trkbarPosition.Maximum Then
-                        ' The track bar is moved only once it lags 50 or more ticks behind, which
-                        ' limits cross-thread updates.
-                        If trkbarPosition.Value <= MidiPlayer.TickNum - 50 Then
-                            UpdateTrackBar(MidiPlayer.TickNum)
+                Select Case MidiPlayer.PlayStatus
+                    Case MidiPlayStatus.Playing
+                        ' Beyond Maximum the bar is left where it is, so its value stays in range.
+                        If MidiPlayer.TickNum <= trkbarPosition.Maximum Then
+                            ' The track bar is moved only once it lags 50 or more ticks behind, which
+                            ' limits cross-thread updates.
+                            If trkbarPosition.Value <= MidiPlayer.TickNum - 50 Then
+                                UpdateTrackBar(MidiPlayer.TickNum)
+                            End If
                         End If
-                    End If
-                    intScore = MidiPlayer.PlayedNoteCount
-                    ' When no notes have been played yet, the divisor becomes 1 and the rate shows
-                    ' 0%. Example: 45 hits of 60 played gives 75%.
-                    If intScore = 0 Then intScore = 1
+                        intScore = MidiPlayer.PlayedNoteCount
+                        ' When no notes have been played yet, the divisor becomes 1 and the rate shows
+                        ' 0%. Example: 45 hits of 60 played gives 75%.
+                        If intScore = 0 Then intScore = 1
 
-                    SetControlProperty(lblScore.Parent, lblScore, "Text", "命中率:" & CInt(MidiPlayer.GetHitedNoteCount / intScore * 100) & "% 得分:" & MidiPlayer.GetHitedNoteScore)
+                        SetControlProperty(lblScore.Parent, lblScore, "Text", "命中率:" & CInt(MidiPlayer.GetHitedNoteCount / intScore * 100) & "% 得分:" & MidiPlayer.GetHitedNoteScore)
 
 
-            End Select
-            System.Threading.Thread.Sleep(1)
-            LockTimerShow = False
+                End Select
+                System.Threading.Thread.Sleep(1)
+            Finally
+                LockTimerShow = False
+            End Try
 
         End If
     End Sub
