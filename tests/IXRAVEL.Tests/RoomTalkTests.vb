@@ -48,6 +48,7 @@ Public Module Room
                 n.CloseNet()
             End If
         Next
+        _frmMusicWorld.timerRefreshUserInfo.Enabled = False             ' 同程序退出房间：成员列表不再刷新
     End Sub
 
     Public Function EP(ByVal net As clsNet, ByVal memberID As Integer) As IPEndPoint
