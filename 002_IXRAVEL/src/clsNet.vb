@@ -219,13 +219,15 @@ Public Class clsNet
     End Function
 
     ''' <summary>
-    ''' 关闭连接(测试与退出时使用)
+    ''' 关闭连接(测试时使用)
     ''' </summary>
     Public Sub CloseNet()
         If Not timerStatus Is Nothing Then timerStatus.Stop()
         StopVoice()
         If Not ThreadReceive Is Nothing Then ThreadReceive.Abort()
         If Not ThreadSendMIDI Is Nothing Then ThreadSendMIDI.Abort()
+        ThreadReceive = Nothing
+        ThreadSendMIDI = Nothing
         If Not UDPClient Is Nothing Then UDPClient.Close()
         UDPClient = Nothing
     End Sub

@@ -30,10 +30,12 @@ Public Class ServerMIDITests
     Private ReadOnly Saved As String = strLocalMIDIXMLFile
     Private ReadOnly OldNet As clsNet = IXRAVELNet
     Private ReadOnly Song As String = TempFile("小星星.mid")
+    Private ReadOnly LocalXML As clsLocalMIDIFileXML
 
     Public Sub New(ByVal catalogue As Catalogue)
         Srv = catalogue.Srv
         strLocalMIDIXMLFile = TempFile("LocalMIDI.dat")
+        LocalXML = New clsLocalMIDIFileXML
         Alice = Srv.Client("alice")
         IXRAVELNet = Alice
         Call New WebClient().DownloadFile("http://" & Alice.WebServer & "/data/MIDIResourcesData/2026/01/05/1.mid", Song)
@@ -45,8 +47,9 @@ Public Class ServerMIDITests
         strLocalMIDIXMLFile = Saved
     End Sub
 
-    Private Shared Function Info(ByVal file As String) As clsLocalMIDIFileXML.strucMIDIFileInfo
-        Return New clsLocalMIDIFileXML().GetMIDIFileInfoFromXML("LocalMIDIFile", file)
+    ''' <summary>只读 LocalMIDI.dat：每次 New 都会重写文件，会盖掉接收线程刚写入的应答</summary>
+    Private Function Info(ByVal file As String) As clsLocalMIDIFileXML.strucMIDIFileInfo
+        Return LocalXML.GetMIDIFileInfoFromXML("LocalMIDIFile", file)
     End Function
 
     Private Shared Function XDo(ByVal args As String) As String
