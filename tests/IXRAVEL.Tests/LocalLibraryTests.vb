@@ -53,18 +53,13 @@ Public Class LocalLibraryTests
     ''' <summary>写一个 480 tick/拍、120 拍/分的单轨 MIDI 文件，每个音 240 tick；id &gt; 0 时带 IXRAVEL 的资源编号标记。</summary>
     Private Shared Function WriteMidi(ByVal target As String, ByVal id As UInteger, ParamArray notes() As Integer) As String
         Directory.CreateDirectory(Path.GetDirectoryName(target))
-        Dim trk As New List(Of Byte)(New Byte() {0, &HFF, &H51, 3, 7, &HA1, &H20})
-        If id > 0 Then
-            trk.AddRange(New Byte() {0, &HFF, 6, 12, &HFF, &H59, &HFF, &H50, &HFF, &H59})
-            trk.AddRange(BitConverter.GetBytes(id))
-            trk.AddRange(New Byte() {&HFF, &H41})
-        End If
-        For Each n As Integer In notes
-            trk.AddRange(New Byte() {0, &H90, CByte(n), 100, &H81, &H70, &H80, CByte(n), 64})
+        Dim trk As New List(Of String) From {"0 FF5103 07A120"}
+        If id > 0 Then trk.Add("0 FF060C FF59FF50FF59 " & BitConverter.ToString(BitConverter.GetBytes(id)).Replace("-", "") & " FF41")
+        For i As Integer = 0 To notes.Length - 1
+            trk.Add(i * 240 & " 90" & notes(i).ToString("X2") & "64")
+            trk.Add((i + 1) * 240 & " 80" & notes(i).ToString("X2") & "40")
         Next
-        trk.AddRange(New Byte() {0, &HFF, &H2F, 0})
-        Dim head As Byte() = {&H4D, &H54, &H68, &H64, 0, 0, 0, 6, 0, 0, 0, 1, 1, &HE0, &H4D, &H54, &H72, &H6B}
-        File.WriteAllBytes(target, head.Concat(BitConverter.GetBytes(trk.Count).Reverse()).Concat(trk).ToArray())
+        File.WriteAllBytes(target, Smf(trk.ToArray()))
         Return target
     End Function
 

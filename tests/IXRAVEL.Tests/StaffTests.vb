@@ -195,29 +195,10 @@ Public Class StaffTests
         Return events
     End Function
 
-    ''' <summary>写出 MIDI 文件（一个音轨为格式0，多个为格式1），每个事件 {tick, 字节...}</summary>
+    ''' <summary>写出 MIDI 文件（经 Player.Smf），每个事件 {tick, 字节...}</summary>
     Private Shared Function WriteMidi(ByVal ParamArray tracks() As List(Of Integer())) As String
-        Dim bytes As New List(Of Byte) From {&H4D, &H54, &H68, &H64, 0, 0, 0, 6, 0, CByte(Math.Min(1, tracks.Length - 1)), 0, CByte(tracks.Length), 1, &HE0}
-        For Each track As List(Of Integer()) In tracks
-            Dim data As New List(Of Byte)
-            Dim last As Integer = 0
-            For Each ev As Integer() In track.OrderBy(Function(e) e(0)).Concat({New Integer() {track.Max(Function(e) e(0)), &HFF, &H2F, 0}})
-                Dim delta As Integer = ev(0) - last
-                Dim vlq As New List(Of Byte) From {CByte(delta And &H7F)}
-                delta >>= 7
-                While delta > 0
-                    vlq.Insert(0, CByte((delta And &H7F) Or &H80))
-                    delta >>= 7
-                End While
-                data.AddRange(vlq)
-                data.AddRange(ev.Skip(1).Select(Function(b) CByte(b)))
-                last = ev(0)
-            Next
-            bytes.AddRange({&H4D, &H54, &H72, &H6B, 0, 0, CByte(data.Count >> 8), CByte(data.Count And &HFF)})
-            bytes.AddRange(data)
-        Next
         Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), "ixravel-staff-" & Guid.NewGuid().ToString("N") & ".mid")
-        File.WriteAllBytes(path, bytes.ToArray())
+        File.WriteAllBytes(path, Smf(tracks.Select(Function(t) t.Select(Function(ev) ev(0) & " " & String.Concat(ev.Skip(1).Select(Function(b) b.ToString("X2")))).ToArray()).ToArray()))
         Return path
     End Function
 
