@@ -25,8 +25,6 @@ Public Class frmLoginNet
         End If
 
         Me.Close()
-        Me.Close()
-        Me.Dispose()
 
     End Sub
 
@@ -34,8 +32,6 @@ Public Class frmLoginNet
 
         Shell("explorer " & "http://" & IXRAVELNet.WebServer & "/MemberInfo/MemberRegister.aspx", AppWinStyle.NormalFocus)
         Me.Close()
-        Me.Close()
-        Me.Dispose()
 
     End Sub
 
@@ -43,8 +39,6 @@ Public Class frmLoginNet
 
         Shell("explorer " & "http://" & IXRAVELNet.WebServer & "/MemberInfo/MemberLogin.aspx", AppWinStyle.NormalFocus)
         Me.Close()
-        Me.Close()
-        Me.Dispose()
 
     End Sub
 

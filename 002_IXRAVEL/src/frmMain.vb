@@ -286,6 +286,8 @@ Public Class frmMain
         MidiPlayerIni()
 
         CreatStaffInfo(IXRAVELMidiInfo.MIDIFile)
+        ' The progress form had the focus; the main window takes it back, as on Windows when a form closes.
+        Me.Activate()
 
     End Sub
 
@@ -950,18 +952,19 @@ EndLoop:
         playspeedmenu.DropDownItems.Add(normalplayspeedmenu)
         normalplayspeedmenu.Name = "PlaySpeedNormal"
 
-        playspeedmenu.DropDownItems.Add(slowplayspeedmenu)
         ' Slow/quick items start disabled. OpenMIDI enables them once a file is loaded.
         slowplayspeedmenu.Enabled = False
         slowplayspeedmenu.Name = "PlaySpeedSlow"
         slowplayspeedmenu.ShortcutKeyDisplayString = "Ctr+↓"
         slowplayspeedmenu.ShortcutKeys = Keys.Control Or Keys.Down
+        ' Added after ShortcutKeys is set: Mono registers a shortcut only for an item added with it.
+        playspeedmenu.DropDownItems.Add(slowplayspeedmenu)
 
-        playspeedmenu.DropDownItems.Add(quickplayspeedmenu)
         quickplayspeedmenu.Enabled = False
         quickplayspeedmenu.Name = "PlaySpeedQuick"
         quickplayspeedmenu.ShortcutKeyDisplayString = "Ctr+↑"
         quickplayspeedmenu.ShortcutKeys = Keys.Control Or Keys.Up
+        playspeedmenu.DropDownItems.Add(quickplayspeedmenu)
 
         Dim normaldownspeedmenu As New System.Windows.Forms.ToolStripMenuItem("中速(4秒)", Nothing, AddressOf ChangeDownSpeed)
         Dim slowdownspeedmenu As New System.Windows.Forms.ToolStripMenuItem("减慢(+1秒)", Nothing, AddressOf ChangeDownSpeed)
@@ -969,33 +972,33 @@ EndLoop:
 
         downspeedmenu.DropDownItems.Add(normaldownspeedmenu)
         normaldownspeedmenu.Name = "DownSpeedNormal"
-        downspeedmenu.DropDownItems.Add(slowdownspeedmenu)
         slowdownspeedmenu.Enabled = False
         slowdownspeedmenu.Name = "DownSpeedSlow"
         slowdownspeedmenu.ShortcutKeyDisplayString = "Ctr+←"
         slowdownspeedmenu.ShortcutKeys = Keys.Control Or Keys.Left
+        downspeedmenu.DropDownItems.Add(slowdownspeedmenu)
 
-        downspeedmenu.DropDownItems.Add(quickdownspeedmenu)
         quickdownspeedmenu.Enabled = False
         quickdownspeedmenu.Name = "DownSpeedQuick"
         quickdownspeedmenu.ShortcutKeyDisplayString = "Ctr+→"
         quickdownspeedmenu.ShortcutKeys = Keys.Control Or Keys.Right
+        downspeedmenu.DropDownItems.Add(quickdownspeedmenu)
 
 
         Dim PreBarLine As New System.Windows.Forms.ToolStripMenuItem("上一小节", Nothing, AddressOf ChangeCurrentPostion)
         Dim NextBarLine As New System.Windows.Forms.ToolStripMenuItem("下一小节", Nothing, AddressOf ChangeCurrentPostion)
 
-        currentpositionmenu.DropDownItems.Add(PreBarLine)
         PreBarLine.Enabled = False
         PreBarLine.Name = "PreBarLine"
         PreBarLine.ShortcutKeyDisplayString = "Ctr+PgUp"
         PreBarLine.ShortcutKeys = Keys.Control Or Keys.PageUp
+        currentpositionmenu.DropDownItems.Add(PreBarLine)
 
-        currentpositionmenu.DropDownItems.Add(NextBarLine)
         NextBarLine.Enabled = False
         NextBarLine.Name = "NextBarLine"
         NextBarLine.ShortcutKeyDisplayString = "Ctr+PgDn"
         NextBarLine.ShortcutKeys = Keys.Control Or Keys.PageDown
+        currentpositionmenu.DropDownItems.Add(NextBarLine)
 
         ms.Dock = DockStyle.Top
         Me.MainMenuStrip = ms
@@ -1177,6 +1180,8 @@ EndLoop:
         If IXRAVELNet.MusicWorld.LoginServerStatus = 1 Then
             _frmMusicWorld.Show()
             _frmMusicWorld.Focus()
+            ' Under Mono the shown child can stay behind the player, which BringToFront alone does not lower.
+            _frmMIDIPlayer.SendToBack()
             _frmMusicWorld.BringToFront()
         Else
             Dim frmLogin As New frmLoginNet

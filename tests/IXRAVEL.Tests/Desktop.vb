@@ -14,7 +14,12 @@ Public Module Desktop
     End Function
 
     Private Function XDoTool(ByVal args As String) As String
-        Dim psi As New ProcessStartInfo("xdotool", args)
+        Return ProgramOutput("xdotool", args)
+    End Function
+
+    ''' <summary>运行 program，返回它的标准输出。</summary>
+    Public Function ProgramOutput(ByVal program As String, ByVal args As String) As String
+        Dim psi As New ProcessStartInfo(program, args)
         psi.UseShellExecute = False
         psi.RedirectStandardOutput = True
         Using p As Process = Process.Start(psi)

@@ -60,7 +60,7 @@ Public Class StandInServer
         Return net
     End Function
 
-    Public Sub Dispose() Implements IDisposable.Dispose
+    Public Overridable Sub Dispose() Implements IDisposable.Dispose
         For Each c In Clients
             Try
                 c.CloseNet()
