@@ -13,7 +13,7 @@ Public Module Desktop
         Return Process.Start(psi)
     End Function
 
-    Private Function XDoTool(ByVal args As String) As String
+    Public Function XDoTool(ByVal args As String) As String
         Return ProgramOutput("xdotool", args)
     End Function
 

@@ -24,9 +24,6 @@ Public Class MainWindowTests
         End Sub
     End Class
 
-    Public Sub New(ByVal server As Server)
-    End Sub
-
     ''' <summary>网络 > 登录YOPOYA音乐世界 打开登录框(模态，不等它返回)，填好后按回车(登录 是 AcceptButton)</summary>
     Private Shared Sub LoginThroughTheDialog(ByVal user As String, ByVal password As String)
         _frmMain.BeginInvoke(New Action(Sub() MenuItem("NetMenu", "EnterMusicWorldMenu").PerformClick()))

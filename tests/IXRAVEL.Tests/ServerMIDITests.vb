@@ -52,16 +52,8 @@ Public Class ServerMIDITests
         Return LocalXML.GetMIDIFileInfoFromXML("LocalMIDIFile", file)
     End Function
 
-    Private Shared Function XDo(ByVal args As String) As String
-        Dim psi As New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        Using p As Process = Process.Start(psi)
-            XDo = p.StandardOutput.ReadToEnd
-            p.WaitForExit()
-        End Using
-    End Function
-
     Private Shared Function Titled(ByVal title As String) As String()
-        Return XDo("search --onlyvisible --name .").Split(ControlChars.Lf).Where(Function(id) id <> "" AndAlso XDo("getwindowname " & id).Trim = title).ToArray
+        Return XDoTool("search --onlyvisible --name .").Split(ControlChars.Lf).Where(Function(id) id <> "" AndAlso XDoTool("getwindowname " & id).Trim = title).ToArray
     End Function
 
     ''' <summary>在后台等一个新的、标题为 title 的窗口(主窗口也可能叫 IXRAVEL)，可先输入 typed，再按 keys。</summary>
@@ -75,8 +67,8 @@ Public Class ServerMIDITests
                                                  Threading.Thread.Sleep(200)
                                              Loop
                                              If id Is Nothing Then Return
-                                             If typed IsNot Nothing Then XDo("windowfocus --sync " & id & " type --delay 20 " & typed)
-                                             XDo("windowfocus --sync " & id & " key " & keys)
+                                             If typed IsNot Nothing Then XDoTool("windowfocus --sync " & id & " type --delay 20 " & typed)
+                                             XDoTool("windowfocus --sync " & id & " key " & keys)
                                          End Sub)
     End Function
 
