@@ -25,7 +25,7 @@ Public Class MusicWorldTests
     Private Shared Sub EnterRoom(ByVal net As clsNet, ByVal roomID As Integer, Optional ByVal lockCode As String = "")
         net.MusicWorld.RequestLoginRoomID = roomID
         net.RequestLoginRoom(CUShort(roomID), lockCode)
-        Assert.True(StandInServer.WaitFor(Function() net.MusicWorld.CurrentUserInfo.RoomID = roomID), "进入房间 " & roomID)
+        Assert.True(StandInServer.WaitFor(Function() net.MusicWorld.LoginRoomReceiveStatus AndAlso net.MusicWorld.CurrentUserInfo.RoomID = roomID), "进入房间 " & roomID)
     End Sub
 
     <Fact>
@@ -115,14 +115,14 @@ Public Class MusicWorldTests
                 ' 房间主人而非管理员：只能任命管理员
                 Assert.Null(items("AppointMIDI"))
                 Assert.NotNull(items("AppointRoomManager"))
-                act(10001, "AppointRoomManager", "AppointRoomManager", Function() alice.MusicWorld.CurrentUserInfo.IsRoomManager)
+                act(10001, "AppointRoomManager", "AppointRoomManager", Function() Seen(alice, 10001).IsRoomManager)
                 Assert.False(menuOn(10001)("KickOutRoom").Enabled)                 '不能请出自己
-                act(10002, "AppointMIDI", "AppointRoomMIDI", Function() bob.MusicWorld.CurrentUserInfo.IsRoomMIDI)
+                act(10002, "AppointMIDI", "AppointRoomMIDI", Function() Seen(alice, 10002).IsRoomMIDI)
                 Assert.True(CType(menuOn(10002)("AppointMIDI"), ToolStripMenuItem).Checked)
-                act(10002, "AppointMic", "AppointRoomMic", Function() bob.MusicWorld.CurrentUserInfo.IsRoomMic)
+                act(10002, "AppointMic", "AppointRoomMic", Function() Seen(alice, 10002).IsRoomMic)
                 act(10001, "AppointMic", "AppointRoomMic", Function() alice.MicCount = 2 And bob.MicCount = 2)
                 act(10002, "AppointMic", "AppointRoomMic", Function() Not bob.MusicWorld.CurrentUserInfo.IsRoomMic And alice.MicCount = 1)
-                act(10006, "KickOutRoom", "KickOutRoom", Function() alice.MusicWorld.UserInfo.Length = 2)
+                act(10006, "KickOutRoom", "KickOutRoom", Function() alice.MusicWorld.UserInfo.Length = 2 And bob.MusicWorld.UserInfo.Length = 2)   '其后也读鲍勃的列表
                 Assert.Equal("RoomMIDI", form.tViewUserInfo.Nodes("UsersInRoom").Nodes("10002").StateImageKey)
             End Sub)
         ' 代理主人不是管理员：菜单没有键盘、麦克与请出

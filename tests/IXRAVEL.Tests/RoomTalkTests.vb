@@ -23,7 +23,7 @@ Public Module Room
         Dim net As clsNet = srv.Client(user)
         net.MusicWorld.RequestLoginRoomID = roomID
         net.RequestLoginRoom(CUShort(roomID), "")
-        Assert.True(Pump(Function() net.MusicWorld.CurrentUserInfo.RoomID = roomID), user & " 进入房间")
+        Assert.True(Pump(Function() net.MusicWorld.LoginRoomReceiveStatus AndAlso net.MusicWorld.CurrentUserInfo.RoomID = roomID), user & " 进入房间")
         Return net
     End Function
 
@@ -51,7 +51,9 @@ Public Module Room
         _frmMusicWorld.timerRefreshUserInfo.Enabled = False             ' 同程序退出房间：成员列表不再刷新
     End Sub
 
+    ''' <summary>memberID 在 net 自己的成员列表里的地址，先等它进这份列表。</summary>
     Public Function EP(ByVal net As clsNet, ByVal memberID As Integer) As IPEndPoint
+        Assert.True(Pump(Function() net.GetUserArrayIDFromMemgerID(memberID) >= 0), memberID & " 在成员列表里")
         Return net.MusicWorld.UserInfo(net.GetUserArrayIDFromMemgerID(memberID)).UserEP(0)
     End Function
 
