@@ -54,7 +54,7 @@ Public Module Room
     ''' <summary>memberID 在 net 自己的成员列表里的地址，先等它进这份列表。</summary>
     Public Function EP(ByVal net As clsNet, ByVal memberID As Integer) As IPEndPoint
         Assert.True(Pump(Function() net.GetUserArrayIDFromMemgerID(memberID) >= 0), memberID & " 在成员列表里")
-        Return net.MusicWorld.UserInfo(net.GetUserArrayIDFromMemgerID(memberID)).UserEP(0)
+        Return Seen(net, memberID).UserEP(0)
     End Function
 
     Public Function Seen(ByVal net As clsNet, ByVal memberID As Integer) As clsNet.strucUserInfo
