@@ -98,13 +98,14 @@ Public Class clsLocalMIDIFileXML
     CreatLocalMIDIXML()
   End Sub
   ''' <summary>
-  ''' Matches by substring, so a file in any subfolder of a stored path counts as inside it. Returns
+  ''' Matches by substring of whole folder names, so a file in any subfolder of a stored path counts
+  ''' as inside it, and one in a sibling folder whose name only begins alike does not. Returns
   ''' False when no paths are stored.
   ''' </summary>
   Public Function ISInMIDIPath(ByVal strMIDIFile As String, ByVal dsDataSet As DataSet) As Boolean
     Dim drRows As DataRow() = dsDataSet.Tables("LocalMIDIPath").Select()
     For Each drRow As DataRow In drRows
-      If InStr(strMIDIFile, CType(drRow.Item("LocalMIDIPathName"), String)) > 0 Then
+      If InStr(strMIDIFile & Path.DirectorySeparatorChar, CType(drRow.Item("LocalMIDIPathName"), String) & Path.DirectorySeparatorChar) > 0 Then
         Return True
       End If
     Next
@@ -118,7 +119,7 @@ Public Class clsLocalMIDIFileXML
   Public Function DeleteChildOfMIDIPath(ByVal strMIDIPath As String, ByVal dsDataSet As DataSet) As Boolean
     Dim drRows As DataRow() = dsDataSet.Tables("LocalMIDIPath").Select()
     For Each drRow As DataRow In drRows
-      If InStr(CType(drRow.Item("LocalMIDIPathName"), String), strMIDIPath) > 0 Then
+      If InStr(CType(drRow.Item("LocalMIDIPathName"), String) & Path.DirectorySeparatorChar, strMIDIPath & Path.DirectorySeparatorChar) > 0 Then
         dsDataSet.Tables("LocalMIDIPath").Rows.Remove(drRow)
         dsDataSet.Tables("LocalMIDIPath").AcceptChanges()
       End If
@@ -207,7 +208,8 @@ Public Class clsLocalMIDIFileXML
     ' fails.
     WriteXmlFileFromDataSet(strLocalMIDIXMLFile, dsDataSetup)
     '----------------------------路径保存----------------------------------
-    If Not ISInMIDIPath(strMIDIFileName, dsDataSetup) Then
+    ' Only a library file's folder is a library folder; downloaded files stay out of the scan.
+    If strType = "LocalMIDIFile" AndAlso Not ISInMIDIPath(strMIDIFileName, dsDataSetup) Then
       drPath = dsDataSetup.Tables("LocalMIDIPath").NewRow
       drPath.Item("LocalMIDIPathName") = Path.GetDirectoryName(strMIDIFileName)
       dsDataSetup.Tables("LocalMIDIPath").Rows.Add(drPath)
@@ -249,8 +251,8 @@ Public Class clsLocalMIDIFileXML
     End If
   End Function
   ''' <summary>
-  ''' Returns Nothing when the file is not on disk. Otherwise the row is created if needed and then
-  ''' read back together with the stored scores.
+  ''' Returns Nothing when the file is not on disk or cannot be parsed. Otherwise the row is created
+  ''' if needed and then read back together with the stored scores.
   ''' </summary>
   Public Function GetMIDIFileInfoFromXML(ByVal strType As String, ByVal strMIDIFileName As String) As strucMIDIFileInfo
     If IO.File.Exists(strMIDIFileName) Then
@@ -277,6 +279,8 @@ Public Class clsLocalMIDIFileXML
       ' above does not have the new row.
       dsDataSetup = ReadXmlFileToDataSet(strLocalMIDIXMLFile)
       drRows = dsDataSetup.Tables(strType).Select("MIDIFileName='" & strMIDIFileName.Replace("'", "''") & "'")
+      ' A file that could not be parsed got no row, and is treated like a missing file.
+      If drRows.Length = 0 Then Return Nothing
       GetMIDIFileInfoFromXML.ID = CInt(drRows(0)("ID"))
       GetMIDIFileInfoFromXML.MIDIFileName = CStr(drRows(0)("MIDIFileName"))
       GetMIDIFileInfoFromXML.MIDITitle = CStr(drRows(0)("Title"))

@@ -67,6 +67,8 @@ Public Class clsMIDIFileAPIPlayer
                 ' The error text ends at the first null character, and only the part before it
                 ' is printed.
                 Debug.Print(Left(rtnmsg, InStr(1, rtnmsg, Chr(0), CompareMethod.Text) - 1))
+                ' Nothing plays, so the status stays as it was.
+                Exit Sub
             End If
             m_Status = 1
         End If

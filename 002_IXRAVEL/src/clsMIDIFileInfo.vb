@@ -251,7 +251,7 @@ Public Class clsMIDIFileInfo
         _MIDIInfo.MIDIResourceLevel = -1 '重设和弦级别为不存在
         Dim arrayMIDIHead As Byte() = stucMIDIInfoArray.arrayMIDIHead
         Dim arrayTrk As Byte()() = stucMIDIInfoArray.arrayTrk
-        _MIDIInfo.MidiFormat = CByte(arrayMIDIHead(10) * 256 + arrayMIDIHead(9))  'MIDI文件的格式，0-单轨，1多轨，2-多乐段
+        _MIDIInfo.MidiFormat = CByte(arrayMIDIHead(8) * 256 + arrayMIDIHead(9))  'MIDI文件的格式，0-单轨，1多轨，2-多乐段
         _MIDIInfo.NumberOfTracks = arrayMIDIHead(10) * 256 + arrayMIDIHead(11) 'MIDI文件中的音轨数
         _MIDIInfo.Division = arrayMIDIHead(12) * 256 + arrayMIDIHead(13) 'MIDI文件的节拍
         frmProgressBar.Text = "正在分析MIDI文件 - " & Path.GetFileName(_MIDIInfo.MidiFile)
@@ -318,7 +318,7 @@ Public Class clsMIDIFileInfo
                     frmProgressBar.Refresh()
                 End If
                 If Mid(_MIDIInfo.TrackInfo(i).EventInfo(j).MIDIevent, 1, 1) = "9" Then
-                    If _MIDIInfo.TrackInfo(i).usedChannel(CByte("&h" & Mid(_MIDIInfo.TrackInfo(i).EventInfo(j).MIDIevent, 2, 1))).usedInstrument.IndexOf(CStr(_MIDIInfo.TrackInfo(i).EventInfo(j).InstrumentID)) < 0 Then
+                    If ("," & _MIDIInfo.TrackInfo(i).usedChannel(CByte("&h" & Mid(_MIDIInfo.TrackInfo(i).EventInfo(j).MIDIevent, 2, 1))).usedInstrument).IndexOf("," & CStr(_MIDIInfo.TrackInfo(i).EventInfo(j).InstrumentID) & ",") < 0 Then
                         _MIDIInfo.TrackInfo(i).usedChannel(CByte("&h" & Mid(_MIDIInfo.TrackInfo(i).EventInfo(j).MIDIevent, 2, 1))).usedInstrument &= CStr(_MIDIInfo.TrackInfo(i).EventInfo(j).InstrumentID) & ","
                     End If
                 End If
@@ -778,7 +778,7 @@ Public Class clsMIDIFileInfo
                                 For j As Integer = i To EndPoint - 1
                                     NoteDissected(NoteDissected.Length - 1).MIDIevent &= IIf(Len(Hex(arrayTrk(j))) = 1, "0" & Hex(arrayTrk(j)), Hex(arrayTrk(j)))
                                 Next j
-                                Dim StringTemp(EndPoint - StartPoint) As Byte
+                                Dim StringTemp(EndPoint - StartPoint - 1) As Byte
                                 For j As Integer = 0 To StringTemp.Length - 1
                                     StringTemp(j) = arrayTrk(StartPoint + j)
                                 Next
@@ -799,7 +799,7 @@ Public Class clsMIDIFileInfo
                             For j As Integer = i To EndPoint - 1
                                 NoteDissected(NoteDissected.Length - 1).MIDIevent &= IIf(Len(Hex(arrayTrk(j))) = 1, "0" & Hex(arrayTrk(j)), Hex(arrayTrk(j)))
                             Next j
-                            Dim StringTemp(EndPoint - StartPoint) As Byte
+                            Dim StringTemp(EndPoint - StartPoint - 1) As Byte
                             For j As Integer = 0 To StringTemp.Length - 1
                                 StringTemp(j) = arrayTrk(StartPoint + j)
                             Next
@@ -812,7 +812,7 @@ Public Class clsMIDIFileInfo
                             For j As Integer = i To EndPoint - 1
                                 NoteDissected(NoteDissected.Length - 1).MIDIevent &= IIf(Len(Hex(arrayTrk(j))) = 1, "0" & Hex(arrayTrk(j)), Hex(arrayTrk(j)))
                             Next j
-                            Dim StringTemp(EndPoint - StartPoint) As Byte
+                            Dim StringTemp(EndPoint - StartPoint - 1) As Byte
                             For j As Integer = 0 To StringTemp.Length - 1
                                 StringTemp(j) = arrayTrk(StartPoint + j)
                             Next
@@ -830,20 +830,20 @@ Public Class clsMIDIFileInfo
                             For j As Integer = i To EndPoint - 1
                                 NoteDissected(NoteDissected.Length - 1).MIDIevent &= IIf(Len(Hex(arrayTrk(j))) = 1, "0" & Hex(arrayTrk(j)), Hex(arrayTrk(j)))
                             Next j
-                            Dim StringTemp(EndPoint - StartPoint) As Byte
+                            Dim StringTemp(EndPoint - StartPoint - 1) As Byte
                             For j As Integer = 0 To StringTemp.Length - 1
                                 StringTemp(j) = arrayTrk(StartPoint + j)
                             Next
                             NoteDissected(NoteDissected.Length - 1).desc = CStringToVBString(System.Text.Encoding.Default.GetString(StringTemp)) & ";"
                             i = EndPoint - 1
-                        ElseIf ThisMIDImessage = &H5 Then '歌词
+                        ElseIf ThisMIDImessage = &H5 Or ThisMIDImessage = &H7 Then '歌词、开始点
                             Dim VarLengthTemp As stucVarLength = GetVarLength(arrayTrk, i + 2)
                             Dim StartPoint As Integer = i + 2 + VarLengthTemp.LengthOfLength
                             Dim EndPoint As Integer = StartPoint + VarLengthTemp.Length
                             For j As Integer = i To EndPoint - 1
                                 NoteDissected(NoteDissected.Length - 1).MIDIevent &= IIf(Len(Hex(arrayTrk(j))) = 1, "0" & Hex(arrayTrk(j)), Hex(arrayTrk(j)))
                             Next j
-                            Dim StringTemp(EndPoint - StartPoint) As Byte
+                            Dim StringTemp(EndPoint - StartPoint - 1) As Byte
                             For j As Integer = 0 To StringTemp.Length - 1
                                 StringTemp(j) = arrayTrk(StartPoint + j)
                             Next
@@ -856,11 +856,12 @@ Public Class clsMIDIFileInfo
                             For j As Integer = i To EndPoint - 1
                                 NoteDissected(NoteDissected.Length - 1).MIDIevent &= IIf(Len(Hex(arrayTrk(j))) = 1, "0" & Hex(arrayTrk(j)), Hex(arrayTrk(j)))
                             Next j
-                            Dim StringTemp(EndPoint - StartPoint) As Byte
+                            Dim StringTemp(EndPoint - StartPoint - 1) As Byte
                             For j As Integer = 0 To StringTemp.Length - 1
                                 StringTemp(j) = arrayTrk(StartPoint + j)
                             Next
-                            If StringTemp.Length = 13 Then
+                            ' The resource mark is 12 bytes: FF59FF50FF59, the 4-byte ID, FF41.
+                            If StringTemp.Length = 12 Then
                                 If StringTemp(0) = 255 And StringTemp(1) = 89 And StringTemp(2) = 255 And StringTemp(3) = 80 And StringTemp(4) = 255 And StringTemp(5) = 89 And StringTemp(10) = 255 And StringTemp(11) = 65 Then
                                     Dim NumberLevel As UInt32 = BitConverter.ToUInt32(StringTemp, 6)
                                     _MIDIInfo.MIDIResourceID = NumberLevel
@@ -868,8 +869,6 @@ Public Class clsMIDIFileInfo
                             End If
                             NoteDissected(NoteDissected.Length - 1).desc = CStringToVBString(System.Text.Encoding.Default.GetString(StringTemp))
                             i = EndPoint - 1
-                        ElseIf ThisMIDImessage = &H7 Then '开始点
-                            MsgBox("开始点", MsgBoxStyle.Exclamation, "IXRAVEL")
                         ElseIf ThisMIDImessage = &H9 Then '设置速度的歌词
                             Dim VarLengthTemp As stucVarLength = GetVarLength(arrayTrk, i + 2)
                             Dim StartPoint As Integer = i + 2 + VarLengthTemp.LengthOfLength
@@ -877,7 +876,7 @@ Public Class clsMIDIFileInfo
                             For j As Integer = i To EndPoint - 1
                                 NoteDissected(NoteDissected.Length - 1).MIDIevent &= IIf(Len(Hex(arrayTrk(j))) = 1, "0" & Hex(arrayTrk(j)), Hex(arrayTrk(j)))
                             Next j
-                            Dim StringTemp(EndPoint - StartPoint) As Byte
+                            Dim StringTemp(EndPoint - StartPoint - 1) As Byte
                             For j As Integer = 0 To StringTemp.Length - 1
                                 StringTemp(j) = arrayTrk(StartPoint + j)
                             Next
@@ -955,6 +954,13 @@ Public Class clsMIDIFileInfo
                         Else
                             '检查什么地方出了问题
                             MsgBox("无法识别的Meta信息", MsgBoxStyle.Exclamation, "IXRAVEL")
+                            ' Every meta event carries its length, so the parse goes on after it.
+                            Dim VarLengthTemp As stucVarLength = GetVarLength(arrayTrk, i + 2)
+                            Dim EndPoint As Integer = i + 2 + VarLengthTemp.LengthOfLength + VarLengthTemp.Length
+                            For j As Integer = i To EndPoint - 1
+                                NoteDissected(NoteDissected.Length - 1).MIDIevent &= IIf(Len(Hex(arrayTrk(j))) = 1, "0" & Hex(arrayTrk(j)), Hex(arrayTrk(j)))
+                            Next j
+                            i = EndPoint - 1
                         End If
                     Case 0 To 127
                         Dim EndPoint As Integer = CInt(i + ((NoteDissected(KeyNum).MIDIevent.Length - 2) / 2 - 1))

@@ -451,11 +451,11 @@ Public Class clsMIDIPlayer
 
     ''' <summary>
     ''' Runs on a winmm timer thread, not the UI thread, so Tick handlers must marshal any control
-    ''' access. TickNum is raised here without a lock.
+    ''' access. TickNum is raised in one atomic step, so a seek or reset made meanwhile is kept.
     ''' </summary>
     Private Sub MIDITimer(ByVal uID As Integer, ByVal uMsg As Integer, ByVal dwUser As Integer, ByVal dw1 As Integer, ByVal dw2 As Integer)
 
-        PlayerStatus.TickNum += 1
+        Threading.Interlocked.Increment(PlayerStatus.TickNum)
         RaiseEvent Tick()
 
     End Sub

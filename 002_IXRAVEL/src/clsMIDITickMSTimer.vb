@@ -31,11 +31,11 @@ Public Class clsMIDITickMSTimer
     End Property
 
     ''' <summary>
-    ''' Tick fires once every _interval + 1 callbacks. With 2 stored, it fires on every third 1 ms
+    ''' Tick fires once every _interval callbacks. With 2 stored, it fires on every second 1 ms
     ''' callback.
     ''' </summary>
     Private Sub MIDITickMSTimer_Tick(ByVal uID As Integer, ByVal uMsg As Integer, ByVal dwUser As Integer, ByVal dw1 As Integer, ByVal dw2 As Integer)
-        If TickNum >= _interval Then
+        If TickNum >= _interval - 1 Then
             RaiseEvent Tick()
             TickNum = 0
         Else

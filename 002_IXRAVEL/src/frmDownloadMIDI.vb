@@ -68,8 +68,9 @@ Partial Public Class frmDownloadMIDI
     End Sub
 
     Private Sub MIDIFileAttribute(ByVal sender As Object, ByVal e As System.EventArgs)
-        ' Requires a selected row; CellMouseDown selects the row under a right-click before the
-        ' menu opens.
+        ' Acts on the selected row; CellMouseDown selects the row under a right-click before the
+        ' menu opens. On an empty grid there is none.
+        If dgvMIDIInfo.SelectedRows.Count = 0 Then Exit Sub
         Dim dateCreateTime As Date = dgvMIDIInfo.SelectedRows(0).Cells("CreatTime").Value
         Dim intMIDIFileID As Integer = dgvMIDIInfo.SelectedRows(0).Cells("ID").Value
         Dim strMIDIName As String = dgvMIDIInfo.SelectedRows(0).Cells("MIDIName").Value
@@ -109,6 +110,7 @@ Partial Public Class frmDownloadMIDI
     End Sub
 
     Private Sub PlayMIDIFile(ByVal sender As Object, ByVal e As System.EventArgs)
+        If dgvMIDIInfo.SelectedRows.Count = 0 Then Exit Sub
         Dim dateCreateTime As Date = dgvMIDIInfo.SelectedRows(0).Cells("CreatTime").Value
         Dim intMIDIFileID As Integer = dgvMIDIInfo.SelectedRows(0).Cells("ID").Value
         Dim strMIDIName As String = dgvMIDIInfo.SelectedRows(0).Cells("MIDIName").Value
@@ -288,12 +290,12 @@ Partial Public Class frmDownloadMIDI
         intMsgIndex += 1
 
 
+        ' Clear the flag before sending, so a stale True from an earlier search is not taken as
+        ' this reply and a quick reply is not cleared. There is no timeout: the timer keeps
+        ' ticking until the flag turns True.
+        ReceiverMIDIInfo = False
         IXRAVELNet.SendToServer(1, 26, bytMsg, False)
 
-        ' Clear the flag before starting the timer so a stale True from an earlier search is not
-        ' taken as this reply. There is no timeout: the timer keeps ticking until the flag turns
-        ' True.
-        ReceiverMIDIInfo = False
         TimerReceiveMIDIInfo.Enabled = True
         Me.Text = "从YOPOYA服务器下载MIDI文件 - 正在搜索，请稍候..."
         TimerReceiveMIDIInfo.Tag = 0

@@ -19,6 +19,8 @@ Public Class frmLoginNet
         If Trim(txtUserID.Text) = "" Then
             MsgBox("用户名不能为空!", MsgBoxStyle.Exclamation, "用户登录")
             txtUserID.Focus()
+            ' The dialog stays open so the name can be entered.
+            Return
         Else
             '登录服务器
             IXRAVELNet.LoginServer(txtUserID.Text, txtPassword.Text)

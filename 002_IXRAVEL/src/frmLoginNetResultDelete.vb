@@ -8,38 +8,42 @@ Public Class frmLoginNetResultDelete
 
     End Sub
 
+    ''' <summary>
+    ''' The native layout: WORD fields are Short, DWORD and LONG fields are Integer, and the tab
+    ''' stops are an inline array of MAX_TAB_STOPS entries.
+    ''' </summary>
     Private Structure PARAFORMAT2
-        Dim cbSize As Integer
-        Dim wPad1 As Integer
-        Dim dwMask As Long
-        Dim wNumbering As Integer
-        Dim wReserved As Integer
-        Dim dxStartIndent As Long
-        Dim dxRightIndent As Long
-        Dim dxOffset As Long
-        Dim wAlignment As Integer
-        Dim cTabCount As Integer
-        Dim lTabStops As Long()
-        Dim dySpaceBefore As Long
-        Dim dySpaceAfter As Long
-        Dim dyLineSpacing As Long '行间距
-        Dim sStyle As Integer
+        Dim cbSize As Short
+        Dim wPad1 As Short
+        Dim dwMask As Integer
+        Dim wNumbering As Short
+        Dim wReserved As Short
+        Dim dxStartIndent As Integer
+        Dim dxRightIndent As Integer
+        Dim dxOffset As Integer
+        Dim wAlignment As Short
+        Dim cTabCount As Short
+        <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=MAX_TAB_STOPS)> Dim lTabStops As Integer()
+        Dim dySpaceBefore As Integer
+        Dim dySpaceAfter As Integer
+        Dim dyLineSpacing As Integer '行间距
+        Dim sStyle As Short
         Dim bLineSpacingRule As Byte
         Dim bCRC As Byte
-        Dim wShadingWeight As Integer
-        Dim wShadingStyle As Integer
-        Dim wNumberingStart As Integer
-        Dim wNumberingStyle As Integer
-        Dim wNumberingTab As Integer
-        Dim wBorderSpace As Integer
-        Dim wBorderWidth As Integer
-        Dim wBorders As Integer
+        Dim wShadingWeight As Short
+        Dim wShadingStyle As Short
+        Dim wNumberingStart As Short
+        Dim wNumberingStyle As Short
+        Dim wNumberingTab As Short
+        Dim wBorderSpace As Short
+        Dim wBorderWidth As Short
+        Dim wBorders As Short
 
         ''' <summary>
         ''' Len is the upper bound, so the array holds Len + 1 entries.
         ''' </summary>
         Public Sub New(ByVal Len As Integer)
-            lTabStops = New Long(Len) {}
+            lTabStops = New Integer(Len) {}
         End Sub
     End Structure
 
@@ -48,7 +52,7 @@ Public Class frmLoginNetResultDelete
     Private Const MAX_TAB_STOPS As Integer = 32
     Private Const EM_SETPARAFORMAT As Integer = (WM_USER + 71)
 
-    Private Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As Long, ByVal wMsg As Long, ByVal wParam As Long, ByVal lParam As PARAFORMAT2) As Long
+    Private Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As IntPtr, ByRef lParam As PARAFORMAT2) As IntPtr
 
     Private Sub rtxtLoginNetResult_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rtxtLoginNetResult.TextChanged
 
@@ -57,14 +61,14 @@ Public Class frmLoginNetResultDelete
 
         ' EM_SETPARAFORMAT formats only the selected paragraphs, so the whole text is selected
         ' first.
-        sender.SelStart = 0
-        sender.SelLength = Len(sender.Text)
-        ParaFormat.cbSize = Len(ParaFormat)
+        sender.SelectionStart = 0
+        sender.SelectionLength = Len(sender.Text)
+        ParaFormat.cbSize = Runtime.InteropServices.Marshal.SizeOf(ParaFormat)
         ParaFormat.dwMask = PFM_LINESPACING
         ParaFormat.bLineSpacingRule = 5 '0=单倍 1=1.5倍 2=双倍 3=控件高度 5=多倍
         ' Under rule 5 the spacing in lines is dyLineSpacing / 20, so 60 gives three lines.
         ParaFormat.dyLineSpacing = 60   '120=2倍
-        SendMessage(sender.hwnd, EM_SETPARAFORMAT, 0, ParaFormat)
+        SendMessage(sender.Handle, EM_SETPARAFORMAT, IntPtr.Zero, ParaFormat)
 
     End Sub
 

@@ -121,6 +121,7 @@ Public Class frmMIDIFileAttribute
         frmviewReviewInfo.MIDIID = MIDIFileInfo.ID
         frmviewReviewInfo.MIDIFileName = MIDIFileInfo.MIDIFileName
         frmviewReviewInfo.ShowDialog()
+        frmviewReviewInfo.Dispose()
     End Sub
 
     Private Sub btnViewRank_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnViewRank.Click
@@ -128,5 +129,6 @@ Public Class frmMIDIFileAttribute
         frmViewMIDIScoreRankInfo.MIDIID = MIDIFileInfo.ID
         frmViewMIDIScoreRankInfo.MIDIFileName = MIDIFileInfo.MIDIFileName
         frmViewMIDIScoreRankInfo.ShowDialog()
+        frmViewMIDIScoreRankInfo.Dispose()
     End Sub
 End Class

@@ -242,14 +242,13 @@ Partial Public Class frmMIDIPlayer
 
     ''' <summary>
     ''' Elapsed of a Timers.Timer is raised on a pool thread, so a tick can start while the previous
-    ''' one is still running. LockTimerShow makes the new tick do nothing instead of rendering twice
-    ''' at once.
+    ''' one is still running. LockTimerShow, tested and set in one atomic step, makes the new tick do
+    ''' nothing instead of rendering twice at once.
     ''' </summary>
     Private Sub TimerShow_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles TimerShow.Elapsed
         Dim intScore As Integer
 
-        If LockTimerShow = False Then
-            LockTimerShow = True
+        If Threading.Interlocked.CompareExchange(LockTimerShow, 1, 0) = 0 Then
             Try
 
                 RenderNote()
@@ -275,7 +274,7 @@ Partial Public Class frmMIDIPlayer
                 End Select
                 System.Threading.Thread.Sleep(1)
             Finally
-                LockTimerShow = False
+                LockTimerShow = 0
             End Try
 
         End If
@@ -332,6 +331,9 @@ Partial Public Class frmMIDIPlayer
                         Else
                             ShowNote = False
                         End If
+                    Else
+                        ' As in playback, a track with Type 0 shows every event.
+                        ShowNote = True
                     End If
                     If ShowNote = True Then
                         If SpriteExist(i, j) = False Then ShowMIDIEvent(i, j, True)
@@ -497,6 +499,8 @@ Partial Public Class frmMIDIPlayer
 
                         If info.TrackInfo(i).EventInfo(j).ChannelID <= 15 Then
                             blnShow = info.TrackInfo(i).usedChannel(info.TrackInfo(i).EventInfo(j).ChannelID).playNote
+                        Else
+                            blnShow = False
                         End If
                     Else
                         blnShow = True

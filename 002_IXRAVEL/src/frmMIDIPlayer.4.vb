@@ -142,10 +142,11 @@ Partial Public Class frmMIDIPlayer
 
                             'Calculating The Height of The Note
                             Dim intWholeHeight As Integer = (IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrackID).EventInfo(intEventID).NoteOffTime - IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrackID).EventInfo(intEventID).StartTime)
-                            ' The box is modal. After it closes, the method carries on with the
-                            ' negative duration, unlike the pedal path, which clamps it to 0.
+                            ' The box is modal. After it closes, the duration is clamped to 0, as
+                            ' on the pedal path.
                             If intWholeHeight < 0 Then
                                 MsgBox("音符按下时间长度无效", MsgBoxStyle.Exclamation, "IXRAVEL")
+                                intWholeHeight = 0
                             End If
 
                             ' / is floating-point division and the result is rounded into an

@@ -343,8 +343,8 @@ Partial Public Class frmMIDIPlayer
             bytReturnArray = {}
             ReDim bytReturnArray(3)
             '我暂时做一个4的
-            Dim uint2MiByte As UInt16 = intLength \ 266338304
-            Dim uint16kByte As UInt16 = (intLength - 2097152 * uint2MiByte) \ 128
+            Dim uint2MiByte As UInt16 = intLength \ 2097152
+            Dim uint16kByte As UInt16 = (intLength - 2097152 * uint2MiByte) \ 16384
             Dim uint128Byte As UInt16 = (intLength - 2097152 * uint2MiByte - 16384 * uint16kByte) \ 128
             Dim uint1Byte As UInt16 = intLength - 2097152 * uint2MiByte - 16384 * uint16kByte - 128 * uint128Byte
             bytReturnArray(0) = uint2MiByte Or &H80
@@ -353,8 +353,8 @@ Partial Public Class frmMIDIPlayer
             bytReturnArray(3) = uint1Byte
         ElseIf intLength > 16383 Then
             bytReturnArray = {}
-            ReDim bytReturnArray(3)
-            Dim uint2MiByte As UInt16 = intLength \ 2080768
+            ReDim bytReturnArray(2)
+            Dim uint2MiByte As UInt16 = intLength \ 16384
             Dim uint16kByte As UInt16 = (intLength - 16384 * uint2MiByte) \ 128
             Dim uint1Byte As UInt16 = intLength - 16384 * uint2MiByte - 128 * uint16kByte
             bytReturnArray(0) = uint2MiByte Or &H80
@@ -383,7 +383,7 @@ Partial Public Class frmMIDIPlayer
     ''' </summary>
     Private Function GetLengthArray(ByVal intLength As Integer) As Byte()
         Dim bytReturnArray As Byte()
-        If intLength > 16777216 Then
+        If intLength > 16777215 Then
             bytReturnArray = {}
             ReDim bytReturnArray(3)
             '我暂时做一个4的
@@ -395,9 +395,9 @@ Partial Public Class frmMIDIPlayer
             bytReturnArray(1) = uint16kByte
             bytReturnArray(2) = uint128Byte
             bytReturnArray(3) = uint1Byte
-        ElseIf intLength > 65536 Then
+        ElseIf intLength > 65535 Then
             bytReturnArray = {}
-            ReDim bytReturnArray(3)
+            ReDim bytReturnArray(2)
             Dim uint2MiByte As UInt16 = intLength \ 65536
             Dim uint16kByte As UInt16 = (intLength - 65536 * uint2MiByte) \ 256
             Dim uint1Byte As UInt16 = intLength - 65536 * uint2MiByte - 256 * uint16kByte

@@ -279,8 +279,10 @@ Partial Public Class frmMIDIPlayer
         R1 = 0
         For y = Bmp.Height To 0 Step -1
             A1 = y * r
-            G1 = y * r
-            B1 = y * r
+            ' The same orange as the white-key hit: 239, 182 and 98 at the bottom.
+            B1 = y * 239 / Bmp.Height
+            G1 = y * 182 / Bmp.Height
+            R1 = y * 98 / Bmp.Height
             c = Color.FromArgb(A1, B1, G1, R1)
             Gra2d.DrawLine(New Pen(c, 1), 0, y, Note22.Width, y)
         Next

@@ -120,6 +120,8 @@ Partial Public Class frmMIDIPlayer
             Try
                 .BeginScene()
             Catch ex As Exception
+                ' Nothing can be drawn outside a scene, so this frame is skipped.
+                Return
             End Try
 
             '设置渲染模式

@@ -40,9 +40,10 @@ Partial Public Class frmMIDIPlayer
                         End If
 
                         ' Two chords at the same start time would divide by zero, so the speed is
-                        ' set to 0 and the bar does not move.
+                        ' set to 0 and the bar does not move. The speed is per unit of song time,
+                        ' which the play point below is already divided into.
                         If .ChordInBar(intI).StartTime - fltStartTime <> 0 Then
-                            fltSpeed = intStartPosition / (.ChordInBar(intI).StartTime - fltStartTime) / MidiPlayer.PlaySpeedParameter
+                            fltSpeed = intStartPosition / (.ChordInBar(intI).StartTime - fltStartTime)
                         Else
                             fltSpeed = 0
                         End If

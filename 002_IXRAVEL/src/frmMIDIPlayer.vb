@@ -34,7 +34,7 @@ Partial Public Class frmMIDIPlayer
     ''' <summary>
     ''' This flag is kept beside TimerShow; its handling is left to the code that uses the timer.
     ''' </summary>
-    Dim LockTimerShow As Boolean
+    Dim LockTimerShow As Integer
 
 #Region "    Timer    "
 

@@ -397,7 +397,7 @@ Public Class frmMusicWorld
             With IXRAVELNet
                 ' The header shows present/maximum, for example "Lobby(3/50)" with three entries
                 ' in UserInfo and MaxNum 50.
-                UserInRoomNode.Text = .MusicWorld.RoomInfo(intArrayID).RoomName & "(" & .MusicWorld.UserInfo.Length & "/" & .MusicWorld.RoomInfo(intArrayID).MaxNum & ")"
+                UserInRoomNode.Text = .MusicWorld.RoomInfo(intArrayID).RoomName & "(" & If(.MusicWorld.UserInfo Is Nothing, 0, .MusicWorld.UserInfo.Length) & "/" & .MusicWorld.RoomInfo(intArrayID).MaxNum & ")"
                 If Not .MusicWorld.UserInfo Is Nothing Then
                     For i = 0 To .MusicWorld.UserInfo.Length - 1
                         ' The node key and the image key are both the MemberID, so the portrait
@@ -461,9 +461,9 @@ Public Class frmMusicWorld
             Else
                 tViewUserInfo.SelectedNode = tViewUserInfo.Nodes.Item(SelectedNodeParentName).Nodes.Item(SelectedNodeName)
             End If
-        End If
 
-        tViewUserInfo.Nodes.Item("UsersInRoom").Expand()
+            UserInRoomNode.Expand()
+        End If
     End Sub
 
     ''' <summary>
@@ -592,8 +592,9 @@ Public Class frmMusicWorld
                 End With
             Next
             ' In this second pass, a child whose key matches no RoomInfo entry is removed. j
-            ' reaches RoomInfo.Length only when the inner loop ran out without a match.
-            For Each childNode In roomNode.Nodes
+            ' reaches RoomInfo.Length only when the inner loop ran out without a match. The loop
+            ' walks a copy, so a removal does not skip the next child.
+            For Each childNode In roomNode.Nodes.Cast(Of TreeNode).ToArray()
                 Dim j As Integer
                 For j = 0 To IXRAVELNet.MusicWorld.RoomInfo.Length - 1
                     With IXRAVELNet.MusicWorld.RoomInfo(j)
@@ -720,8 +721,8 @@ Public Class frmMusicWorld
 
     ''' <summary>
     ''' Looks only at the direct children of the given node. On a match it also rewrites the text to
-    ''' "Name(online/max)" when it differs, so existing nodes get fresh counts without being added
-    ''' again.
+    ''' "Name(online/max)", or the bare name when both are 0, when it differs, so existing nodes get
+    ''' fresh counts without being added again.
     ''' </summary>
     Private Function IsInTree(ByVal intClassID As Integer, ByVal intZoneID As Integer, _
                               ByVal intRoomID As Integer, ByVal StrRoomName As String, _
@@ -730,8 +731,10 @@ Public Class frmMusicWorld
         Dim childNode As TreeNode
         For Each childNode In node.Nodes
             If childNode.Tag = CStr(intClassID) & ";" & CStr(intZoneID) & ";" & CStr(intRoomID) Then
-                If childNode.Text <> StrRoomName & "(" & intOnlineNum & "/" & intMaxNum & ")" Then
-                    childNode.Text = StrRoomName & "(" & intOnlineNum & "/" & intMaxNum & ")"
+                ' The same rule as for a new node: with both counts 0 only the name is shown.
+                Dim strText As String = If(intOnlineNum = 0 And intMaxNum = 0, StrRoomName, StrRoomName & "(" & intOnlineNum & "/" & intMaxNum & ")")
+                If childNode.Text <> strText Then
+                    childNode.Text = strText
                 End If
                 Return True
             End If

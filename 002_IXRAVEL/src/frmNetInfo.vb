@@ -1,8 +1,7 @@
 Public Class frmNetInfo
   ''' <summary>
-  ''' System.Timers.Timer raises Elapsed on a thread-pool thread, because no SynchronizingObject is
-  ''' set. WriteDataGrid therefore runs off the UI thread, and its grid updates go through
-  ''' SetControlProperty and CallControlMethod.
+  ''' Load sets the form as the SynchronizingObject, so Elapsed and WriteDataGrid, which reads and
+  ''' selects grid rows, run on the UI thread.
   ''' </summary>
   Friend WithEvents FreshTimer As New System.Timers.Timer
 
@@ -29,6 +28,7 @@ Public Class frmNetInfo
     DrawDataGrid()
     ' Interval is in milliseconds, so both tables refresh about once a second.
     Me.FreshTimer.Interval = 1000
+    Me.FreshTimer.SynchronizingObject = Me
     Me.FreshTimer.Start()
     With IXRAVELNet
       If Not IsNothing(.MusicWorld.CurrentUserInfo.UserEP) Then
@@ -514,10 +514,10 @@ Public Class frmNetInfo
     If Not IsNothing(IXRAVELNet.MusicWorld.UserInfo) Then
       For I = 0 To IXRAVELNet.MusicWorld.UserInfo.Length - 1
         With IXRAVELNet.MusicWorld.UserInfo(I)
-          tmpID = IXRAVELNet.UDPClient.GetUDTConnectID(.P2PUserEP)
+          If Not IsNothing(IXRAVELNet.UDPClient) Then tmpID = IXRAVELNet.UDPClient.GetUDTConnectID(.P2PUserEP)
           ' The current user's own entry is skipped by comparing only the first endpoint of each
-          ' user.
-          If Not .UserEP(0).Equals(IXRAVELNet.MusicWorld.CurrentUserInfo.UserEP(0)) Then
+          ' user. Without the current user's endpoints no entry is the user's own.
+          If IsNothing(IXRAVELNet.MusicWorld.CurrentUserInfo.UserEP) OrElse Not .UserEP(0).Equals(IXRAVELNet.MusicWorld.CurrentUserInfo.UserEP(0)) Then
             dataRow = dtSourceCanSort.NewRow()
             dtSourceCanSort.Rows.Add(dataRow)
             J += 1
@@ -567,14 +567,17 @@ Public Class frmNetInfo
   End Sub
 
   ''' <summary>
-  ''' The timer is stopped for the whole refresh and restarted afterwards, so a slow WriteDataGrid
-  ''' never overlaps the next tick. Refreshes then come about one interval after the previous one
-  ''' ended, not on a fixed one-second cadence.
+  ''' The timer is stopped for the whole refresh and restarted afterwards, even when the refresh
+  ''' throws, so a slow WriteDataGrid never overlaps the next tick. Refreshes then come about one
+  ''' interval after the previous one ended, not on a fixed one-second cadence.
   ''' </summary>
   Private Sub FreshTimer_Elapsed(sender As Object, e As Timers.ElapsedEventArgs) Handles FreshTimer.Elapsed
     Me.FreshTimer.Stop()
-    WriteDataGrid()
-    Me.FreshTimer.Start()
+    Try
+      WriteDataGrid()
+    Finally
+      Me.FreshTimer.Start()
+    End Try
   End Sub
 
   ''' <summary>

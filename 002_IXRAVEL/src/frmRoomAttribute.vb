@@ -142,7 +142,7 @@ Public Class frmRoomAttribute
 
         Dim intIndex As Integer
 
-        Dim strLockCode As String = Nothing
+        Dim strLockCode As String = ""
         Dim objLockCode As Object
 
         '必须是房间主人或房间主人代理才能设置锁房密码
@@ -279,13 +279,13 @@ Public Class frmRoomAttribute
         Dim bytTempData2() As Byte
         bytTempData2 = BitConverter.GetBytes(ushtDataLength)
 
-        ReDim Preserve bytData(bytData.Length + bytTempData2.Length)
+        ReDim Preserve bytData(bytData.Length + bytTempData2.Length - 1)
 
         bytTempData2.CopyTo(bytData, intPosition)
         intPosition += bytTempData2.Length
 
 
-        ReDim Preserve bytData(bytData.Length + bytTempData.Length)
+        ReDim Preserve bytData(bytData.Length + bytTempData.Length - 1)
         bytTempData.CopyTo(bytData, intPosition)
         intPosition += bytTempData.Length
 
@@ -339,6 +339,8 @@ Public Class frmRoomAttribute
 
             IXRAVELNet.RequestRoomInfo(CStr(Me.GetRoomIDString(Me.intRoomID)))
 
+            ' As after removing a deputy, the list is rebuilt once the refreshed room info is in.
+            Threading.Thread.Sleep(2000)
             Me.WriteRoomAttribute()
 
             Me.txtNewMasterAgent.Text = ""

@@ -81,6 +81,7 @@ Public Class frmUploadMIDI
             My.Computer.Network.UploadFile(txtMIDIFileName.Text, "http://" & IXRAVELNet.WebServer & "/Uploads/UploadMIDI.aspx?Uploader=" & IXRAVELNet.MusicWorld.CurrentUserInfo.MemberID & "&MIDIName=" & Uri.EscapeDataString(txtMIDIName.Text.Trim) & "&Remarks=" & Uri.EscapeDataString(txtRemarks.Text.Trim) & "&Fingers=" & IIf(bolFingers, 1, 0), "", "", False, 100000)
         Catch ex As Exception
             MsgBox("上传MIDI文件失败", MsgBoxStyle.Exclamation, "IXRAVEL")
+            Me.Text = "上传 MIDI 文件到 IXRAVEL 服务器"
             Exit Sub
         End Try
         MsgBox("上传MIDI文件成功,感谢您对 IXRAVEL 的支持。", MsgBoxStyle.Information, "IXRAVEL")

@@ -69,19 +69,19 @@ Public Class frmVoiceSetup
                 cbxCaptureDevices.SelectedIndex = .MusicWorld.RecordingDeviceIndex
                 ' TrackBar.Value must lie within Minimum..Maximum or the setter throws. The range
                 ' is 0..65535 once LoadLines has found a matching mixer line, and stays at the
-                ' designer's 0..255 otherwise.
-                tbrCaptureVolume.Value = .MusicWorld.RecordingDeviceVolume
+                ' designer's 0..255 otherwise, so the value is kept within Maximum.
+                tbrCaptureVolume.Value = Math.Min(.MusicWorld.RecordingDeviceVolume, tbrCaptureVolume.Maximum)
             Else
                 cbxCaptureDevices.SelectedIndex = 0
-                tbrCaptureVolume.Value = 25308
+                tbrCaptureVolume.Value = Math.Min(25308, tbrCaptureVolume.Maximum)
             End If
 
             If .MusicWorld.PlaybackDeviceIndex <= cbxPlayDevices.Items.Count - 1 Then
                 cbxPlayDevices.SelectedIndex = .MusicWorld.PlaybackDeviceIndex
-                tbrPlayVolume.Value = .MusicWorld.PlaybackDeviceVolume
+                tbrPlayVolume.Value = Math.Min(.MusicWorld.PlaybackDeviceVolume, tbrPlayVolume.Maximum)
             Else
                 cbxPlayDevices.SelectedIndex = 0
-                tbrPlayVolume.Value = 25308
+                tbrPlayVolume.Value = Math.Min(25308, tbrPlayVolume.Maximum)
             End If
         End With
     End Sub
@@ -227,7 +227,10 @@ Public Class frmVoiceSetup
                 End If
 
                 If maxValue >= 0 Then
+                    ' Shown without writing it back, so ValueChanged keeps the line's balance.
+                    mAvoidEvents = True
                     tbrVolume.Value = maxValue
+                    mAvoidEvents = False
                 Else
                     tbrVolume.Enabled = False
                 End If
@@ -241,8 +244,9 @@ Public Class frmVoiceSetup
             Return
         End If
         Dim tbar As TrackBar = CType(sender, TrackBar)
-        ' This needs LoadLines to have stored a MixerLine in Tag for this trackbar.
+        ' Without a MixerLine that LoadLines stored in Tag there is no line to set.
         Dim barLine As MixerLine = CType(tbar.Tag, MixerLine)
+        If barLine Is Nothing Then Return
         ' Both channels get the same volume, which flattens any balance. It also undoes the
         ' Channel.Right that the reads left selected.
         barLine.Channel = Channel.All

@@ -9,8 +9,9 @@ Public Class StopwatchException
 End Class
 
 ''' <summary>
-''' A polling thread starts in the constructor and never ends. While enabled it spins without pause;
-''' otherwise it sleeps 100 ms between checks.
+''' A polling thread starts in the constructor and never ends; it is a background thread, so it does
+''' not keep the program alive. While enabled it spins without pause; otherwise it sleeps 100 ms
+''' between checks.
 ''' </summary>
 Public Class clsMIDITickUSTimer
     Dim _start As Long
@@ -50,6 +51,7 @@ Public Class clsMIDITickUSTimer
 
         ' This is the cost of one QueryPerformanceCounter call, subtracted from every measurement.
         _overhead = _end - _start
+        thrMIDITickUSTimer.IsBackground = True
         thrMIDITickUSTimer.Start()
     End Sub
     Public Sub StartTimer(Optional ByVal description As String = "")

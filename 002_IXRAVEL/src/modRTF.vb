@@ -64,13 +64,14 @@ Module modRTF
 
         intFontItemID = GetFontItemIDFromFontTable(strNewFontTable, CreatFontItem(_font))
 
-        strNewFontAndColor = ""
-        ' For a Color, Nothing is Color.Empty, so an unset color adds no entry.
+        ' The old table is always written. For a Color, Nothing is Color.Empty, so an unset color
+        ' adds no entry; the back color is added to the table that already holds the text color.
+        strNewFontAndColor = CreatColorTableUseColorTable(strColorTable, Nothing)
         If _textColor <> Nothing Then
-            strNewFontAndColor = CreatColorTableUseColor(strColorTable, _textColor)
+            strNewFontAndColor = CreatColorTableUseColor(GetColorTable(strNewFontAndColor), _textColor)
         End If
         If _backColor <> Nothing Then
-            strNewFontAndColor = CreatColorTableUseColor(strColorTable, _backColor)
+            strNewFontAndColor = CreatColorTableUseColor(GetColorTable(strNewFontAndColor), _backColor)
         End If
         sbAll.Append(strNewFontAndColor)
         strNewColorTable = GetColorTable(strNewFontAndColor)
@@ -299,13 +300,15 @@ Module modRTF
 
         rtfFontFamily = New Collections.Specialized.HybridDictionary
         rtfFontFamily.Add(FontFamily.GenericMonospace.Name, RtfFontFamilyDef.Modern)
-        rtfFontFamily.Add(FontFamily.GenericSansSerif, RtfFontFamilyDef.Swiss)
-        rtfFontFamily.Add(FontFamily.GenericSerif, RtfFontFamilyDef.Roman)
+        rtfFontFamily.Add(FontFamily.GenericSansSerif.Name, RtfFontFamilyDef.Swiss)
+        rtfFontFamily.Add(FontFamily.GenericSerif.Name, RtfFontFamilyDef.Roman)
         rtfFontFamily.Add(FF_UNKNOWN, RtfFontFamilyDef.Unknown)
 
-        ' Any font not found by name is written as \fnil with its name encoded byte by byte.
+        ' Any font not found by name is written as \fnil. The name follows, encoded byte by byte.
         If rtfFontFamily.Contains(_font.FontFamily.Name) = True Then
             strFontItem = rtfFontFamily(_font.FontFamily.Name)
+            strFontItem = strFontItem & "\fcharset134 "
+            strFontItem = strFontItem & CreatFontNameRtfString(_font)
         Else
             strFontItem = rtfFontFamily(FF_UNKNOWN)
             strFontItem = strFontItem & "\fcharset134 "
@@ -602,8 +605,8 @@ Module modRTF
         ' of it.
         sbNewDocument.Append(" ")
 
-        ' Only CRLF becomes \par. Every other character, including a backslash or brace, is
-        ' written as is and read as RTF.
+        ' A backslash or brace is escaped so it reads as text, and CRLF becomes \par.
+        Newtext = Newtext.Replace("\", "\\").Replace("{", "\{").Replace("}", "\}")
         Newtext = Newtext.Replace(vbCrLf, "\par" & vbCrLf)
 
         sbNewDocument.Append(Newtext)

@@ -318,6 +318,18 @@ Public Class LocalLibraryTests
         Assert.Equal("Pachelbel Canon 3", info.MIDITitle & " " & info.Level)
         Assert.Equal("95 800 1 7 Ann", String.Join(" ", info.MemberHighestHitRate, info.MemberHighestScore, info.MemberRank, info.HighestScoreMember.MemberID, info.HighestScoreMember.NickName))
         Assert.Equal("90 1000 3 2020-01-03", String.Join(" ", info.YourHighestHitRate, info.YourHighestScore, info.YourRank, info.YourHighestScoreCreatTime.ToString("yyyy-MM-dd")))
+        ' 磁盘上有、却不是 MIDI 的文件：提示之后当作没有它，不记入库
+        Dim bad As String = Path.Combine(root, "songs", "Bad.mid")
+        File.WriteAllText(bad, "not midi")
+        Dim closer As New Timer With {.Interval = 200}
+        AddHandler closer.Tick, Sub() Application.OpenForms.Cast(Of Form).Where(Function(f) f.Visible AndAlso f.Text = "IXRAVEL - 文件不是MIDI格式").ToList().ForEach(Sub(f) f.Close())
+        closer.Start()
+        Try
+            Assert.Equal(0, New clsLocalMIDIFileXML().GetMIDIFileInfoFromXML("LocalMIDIFile", bad).ID)
+        Finally
+            closer.Stop()
+        End Try
+        Assert.Equal("Canon.mid", StoredFiles())
     End Sub
 
     ''' <summary>级别选择按会员存入 MemberInfo.dat：登录的会员下次打开资源窗口时还原，别的会员不受影响。</summary>

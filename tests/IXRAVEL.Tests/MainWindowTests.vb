@@ -38,14 +38,27 @@ Public Class MainWindowTests
         PressKey(dialog, "Return")
     End Sub
 
-    ''' <summary>J22：口令错误的提示出现、确认后主窗口可用；再以正确口令登录，音乐世界出现</summary>
+    ''' <summary>J22：空用户名被拒、登录框留着可改正；口令错误的提示出现、确认后主窗口可用；再以正确口令登录，音乐世界出现</summary>
     <Fact>
     Public Sub FailedLoginShowsItsMessageAndLeavesTheMainWindowUsable()
         If IXRAVELNet.MusicWorld.LoginServerStatus = LoginServerStatusCode.登录成功 Then
             Ui(Sub() IXRAVELNet.LogoutServer())
             WaitUntil(Function() IXRAVELNet.MusicWorld.LoginServerStatus = LoginServerStatusCode.未登录)
         End If
-        LoginThroughTheDialog("alice", "wrong")
+        LoginThroughTheDialog(" ", "")
+        Dim warning As String = WaitForWindow("用户登录", 20)
+        Assert.NotEqual("", warning)
+        PressKey(warning, "Return")
+        Threading.Thread.Sleep(1000)
+        Dim dialog As String = WaitForWindow("YOPOYA用户登录", 5)
+        Assert.NotEqual("", dialog)
+        Ui(Sub()
+               With Application.OpenForms.OfType(Of frmLoginNet).Single
+                   .txtUserID.Text = "alice"
+                   .txtPassword.Text = "wrong"
+               End With
+           End Sub)
+        PressKey(dialog, "Return")
         Dim message As String = WaitForWindow("IXRAVEL - 用户账号或口令错误", 20)
         Assert.NotEqual("", message)
         PressKey(message, "Return")

@@ -180,6 +180,63 @@ Public Class MusicWorldTests
         Assert.False(StandInServer.WaitFor(Function() room().RoomName <> "肖邦小厅", 1000))
     End Sub
 
+    ''' <summary>J26：成员列表刷新时还没收到成员列表，标题按 0 人；所在房间不在刚浏览的目录列表里，列表为空，都不出错</summary>
+    <Fact>
+    Public Sub MemberListRefreshWithoutTheListOrTheRoom()
+        Dim erin As clsNet = Srv.Client("erin")
+        Dim form As frmMusicWorld = modMain._frmMusicWorld
+        RoomInfo(erin, "2;1;0")
+        erin.MusicWorld.CurrentUserInfo.RoomID = 301                      '进房的应答还没带来成员列表
+        Try
+            StandInServer.AsProgramClient(erin,
+                Sub()
+                    If form.tViewUserInfo.ImageList Is Nothing Then StandInServer.CallPrivate(form, "frmMusicWorld_Load", form, EventArgs.Empty)
+                    StandInServer.CallPrivate(form, "RefreshUserInfo")
+                    Assert.Equal("大厅(0/100)", form.tViewUserInfo.Nodes("UsersInRoom").Text)
+                    RoomInfo(erin, "1;1;0")                                     '又浏览到别的区
+                    StandInServer.CallPrivate(form, "RefreshUserInfo")
+                    Assert.Equal(0, form.tViewUserInfo.Nodes.Count)
+                End Sub)
+        Finally
+            erin.MusicWorld.CurrentUserInfo.RoomID = 0
+        End Try
+    End Sub
+
+    ''' <summary>J25：保存房间属性的 (1,10) 包以房间介绍结束，其后没有多余的字节(在本机另起一个 UDT 端点收下这个包)</summary>
+    <Fact>
+    Public Sub RoomAttributesPacketEndsWithTheRemarks()
+        Dim erin As clsNet = Srv.Client("erin")
+        RoomInfo(erin, "1;2;0")
+        Dim free As New Net.Sockets.UdpClient(0)
+        Dim port As Integer = CType(free.Client.LocalEndPoint, Net.IPEndPoint).Port
+        free.Close()
+        Dim peer As New IXRAVEL_UDT.UDTClient(port)
+        Dim server As Net.IPEndPoint = erin.ServerIPEndPoint
+        Dim f As New frmRoomAttribute With {.intRoomID = 201}
+        Dim msg As Byte() = Nothing
+        Try
+            erin.ServerIPEndPoint = New Net.IPEndPoint(Net.IPAddress.Loopback, port)
+            StandInServer.AsProgramClient(erin,
+                Sub()
+                    f.Show()
+                    f.txtRoomRemarks.Text = "欢迎光临"
+                    StandInServer.CallPrivate(f, "btnSave_Click", Nothing, EventArgs.Empty)
+                End Sub)
+            Dim reader = Threading.Tasks.Task.Run(Sub()
+                                                      Dim from As Net.IPEndPoint = Nothing
+                                                      msg = peer.Receive(from)
+                                                  End Sub)
+            Assert.True(reader.Wait(15000))
+        Finally
+            erin.ServerIPEndPoint = server
+            f.Close()
+            peer.Close()
+        End Try
+        Assert.Equal({1, 10}, msg.Take(2).Select(Function(b) CInt(b)))
+        Dim remarksAt As Integer = 2 + 2 + 1 + msg(4) + 3                 '房间号、名称(长度与密文)、级别两个、网络播放
+        Assert.Equal(remarksAt + 2 + BitConverter.ToUInt16(msg, remarksAt), msg.Length)
+    End Sub
+
     <Fact>
     Public Sub OwnProfileIsSavedAndOthersAreOnlyViewed()
         Dim alice As clsNet = Srv.Client("alice")

@@ -257,6 +257,29 @@ Public Class NetworkTests
         End Try
     End Sub
 
+    ''' <summary>只作客户端的 UDT 端点(端口 0，由系统选端口)也能发送：对方收到数据</summary>
+    <Fact>
+    Public Sub ClientOnlyUDTEndPointSends()
+        Dim free As New Net.Sockets.UdpClient(0)
+        Dim port As Integer = CType(free.Client.LocalEndPoint, Net.IPEndPoint).Port
+        free.Close()
+        Dim peer As New IXRAVEL_UDT.UDTClient(port)
+        Dim client As New IXRAVEL_UDT.UDTClient(0)
+        Try
+            Assert.Equal(3, client.Send({7, 8, 9}, 3, New Net.IPEndPoint(Net.IPAddress.Loopback, port)))
+            Dim got As Byte() = Nothing
+            Dim reader = Threading.Tasks.Task.Run(Sub()
+                                                      Dim from As Net.IPEndPoint = Nothing
+                                                      got = peer.Receive(from)
+                                                  End Sub)
+            Assert.True(reader.Wait(15000))
+            Assert.Equal(New Byte() {7, 8, 9}, got)
+        Finally
+            client.Close()
+            peer.Close()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub MessagesAreMainCodeSubCodeThenPayload()
         Assert.Equal(New Byte() {1, 14, 9, 8}, clsNet.BuildMessage(1, 14, {9, 8}))

@@ -189,4 +189,35 @@ Public Class PlayAlongTests
         Assert.Equal("3"c, IXRAVELMidiInfo.MidiInfo.TrackInfo(1).EventInfo.First(Function(e) e.MIDIevent = "903C64").Fingers)
         Assert.Equal("3"c, arraySprite.First(Function(s) s.show And s.note = 60).fingers)
     End Sub
+
+    ''' <summary>J19：标了指法的音超过 4095 个时，指法数据的长度占三个字节，存进文件后每个音的指法都读得回来。</summary>
+    <Fact>
+    Public Sub ManyFingeringsAreSavedAndReadBack()
+        Dim notes As New List(Of String)
+        For i As Integer = 0 To 4099
+            notes.Add((i \ 8) * 60 & " 90" & Hex(48 + i Mod 8) & "64")
+            notes.Add((i \ 8) * 60 + 50 & " 80" & Hex(48 + i Mod 8) & "40")
+        Next
+        Dim song As String = Path.Combine(Path.GetTempPath(), "ixravel-fingers-" & Guid.NewGuid().ToString("N") & ".mid")
+        File.WriteAllBytes(song, Smf({"0 FF51 03 07A120"}, notes.ToArray()))
+        Open(song)
+        Ui(Sub()
+               With IXRAVELMidiInfo.MidiInfo.TrackInfo(1)
+                   For j As Integer = 0 To .EventInfo.Length - 1
+                       If .EventInfo(j).MIDIevent.StartsWith("9") Then .EventInfo(j).Fingers = "2"
+                   Next
+               End With
+           End Sub)
+        _frmMain.BeginInvoke(New Action(Sub() GetType(IXRAVEL.frmMIDIPlayer).GetMethod("SaveFingers", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(_frmMIDIPlayer, {Nothing, EventArgs.Empty})))
+        Dim saved As Form = Nothing
+        WaitUntil(Function()
+                      saved = Ui(Function() Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Text = "YOPOYA保存指法" AndAlso f.Visible))
+                      Return saved IsNot Nothing
+                  End Function, 60)
+        Ui(Sub() saved.Close())
+        Dim info As New IXRAVEL.clsMIDIFileInfo
+        Ui(Sub() info.MIDIFile = song)
+        Assert.Equal("YOPOYA指法", info.MidiInfo.TrackInfo(2).Title)
+        Assert.Equal(4100, info.MidiInfo.TrackInfo(1).EventInfo.Count(Function(e) e.MIDIevent.StartsWith("9") AndAlso e.Fingers = "2"c))
+    End Sub
 End Class

@@ -364,4 +364,43 @@ Public Class PlayerTests
             Assert.Equal(1500.0F + 480 * 1.25F, piano.First(Function(e) e.MIDIevent = "916C40").StartTime)
         End With
     End Sub
+
+    ''' <summary>开始点与不认识的 Meta 事件（程序名）带着长度跳过，其后的音照常读出；只有不认识的那个先提示一次。</summary>
+    <Fact>
+    Public Sub ParsingGoesOnAfterCuePointsAndUnlistedMetaEvents()
+        Dim file As String = Path.Combine(Path.GetTempPath(), "ixravel-meta-" & Guid.NewGuid().ToString("N") & ".mid")
+        IO.File.WriteAllBytes(file, Smf({"0 FF07 03 437565", "0 FF08 02 5058", "0 903C64", "480 903C00", "480 903E64", "960 903E00"}))
+        Dim info As New IXRAVEL.clsMIDIFileInfo
+        Dim parsed As IAsyncResult = _frmMain.BeginInvoke(New Action(Sub() info.MIDIFile = file))
+        Dim boxes As Integer = 0
+        Do Until parsed.IsCompleted
+            boxes += Ui(Function()
+                            Dim shown = Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType().Name = "MessageBoxForm" AndAlso f.Visible).ToArray()
+                            For Each f In shown
+                                f.Close()
+                            Next
+                            Return shown.Length
+                        End Function)
+            Threading.Thread.Sleep(200)
+        Loop
+        _frmMain.EndInvoke(parsed)
+        Assert.Equal(1, boxes)
+        Assert.Equal({"903C64", "903E64"}, info.MidiInfo.TrackInfo(0).EventInfo.Where(Function(e) e.MIDIevent.StartsWith("90") AndAlso e.Velocity > 0).Select(Function(e) e.MIDIevent))
+    End Sub
+
+    ''' <summary>J15：五线谱跟着演奏点在两个和弦之间平移，慢速时也在到达下一个和弦时正好对准它。</summary>
+    <Fact>
+    Public Sub StaffScrollReachesEachChordAtAnySpeed()
+        Open(WriteSong())
+        Dim chords() As clsMIDIFileInfo.stucChordInBar = IXRAVELMidiInfo.MidiInfo.BarLine(0).ChordInBar
+        Dim k As Integer = Enumerable.Range(1, chords.Length - 1).First(Function(i) chords(i).StartTime > chords(i - 1).StartTime AndAlso chords(i).StartPosition <> chords(i - 1).StartPosition)
+        Try
+            Ui(Sub() MidiPlayer.PlaySpeedParameter = 2)
+            MidiPlayer.TickNum = CInt(chords(k).StartTime * 2)
+            Dim offset As Integer = Ui(Function() CInt(GetType(IXRAVEL.frmMIDIPlayer).GetMethod("GetCurrentBarOffset", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(_frmMIDIPlayer, {0})))
+            Assert.Equal(4 - chords(k).StartPosition, offset)
+        Finally
+            Click("ControlMenu", "PlaySpeedMenu", "PlaySpeedNormal")
+        End Try
+    End Sub
 End Class

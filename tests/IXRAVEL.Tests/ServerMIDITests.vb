@@ -115,12 +115,30 @@ Public Class ServerMIDITests
                              Assert.True(Pump(Function() Not dlg.TimerReceiveMIDIInfo.Enabled))
                              Return String.Join(",", dlg.dgvMIDIInfo.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("ID").Value)))
                          End Function
+            ' 还没有搜索结果时，右键菜单的 详细信息 与 播放MIDI 什么也不做
+            For Each item In {"MIDIFileAttribute", "PlayMIDIFile"}
+                GetType(frmDownloadMIDI).GetMethod(item, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(dlg, {Nothing, EventArgs.Empty})
+            Next
             Assert.Equal("1,2,3,4,5,6,7,8,9,10", search("", -1, 1))
             Assert.Equal("搜索结果 - 1/2 页", dlg.gbxMIDIInfo.Text)
             Assert.StartsWith("11,12,13,14,15", search("", -1, 2))                 ' 上传的测试先跑时还有 16
             Assert.Equal("2,6,7,10,13", search("", 2, 1))
             Assert.Equal("7,10,13", search(" 练习 ", 2, 1))
             Assert.Equal("1", search("twinkle", -1, 1))
+
+            ' 详细信息：试听用的临时副本只作网络曲目记下，它的文件夹不成为本地MIDI目录
+            Dim folders = Function() String.Join("|", ReadXmlFileToDataSet(strLocalMIDIXMLFile).Tables("LocalMIDIPath").Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
+            Dim before As String = folders()
+            Dim closer As New Timer With {.Interval = 200}
+            AddHandler closer.Tick, Sub() Application.OpenForms.OfType(Of frmMIDIFileAttribute).Where(Function(a) a.Visible).ToList().ForEach(Sub(a) a.btnConfirm.PerformClick())
+            closer.Start()
+            Try
+                dlg.dgvMIDIInfo.Rows(0).Selected = True
+                GetType(frmDownloadMIDI).GetMethod("MIDIFileAttribute", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(dlg, {Nothing, EventArgs.Empty})
+            Finally
+                closer.Stop()
+            End Try
+            Assert.Equal(before, folders())
 
             Dim download = Sub()
                                dlg.dgvMIDIInfo.Rows(0).Selected = True

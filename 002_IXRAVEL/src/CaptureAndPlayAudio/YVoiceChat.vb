@@ -164,7 +164,8 @@ Public Class CaptureAudioDevice
 
             captureNotify.SetNotificationPositions(New BufferPositionNotify() {bufferPositionNotifyHalf, bufferPositionNotifyFull})
         Catch ex As Exception
-
+            ' Without notifications the capture thread would wait for ever, so Start fails instead.
+            Throw
         End Try
     End Sub
 
@@ -248,8 +249,9 @@ Public Class PlayAudioDevice
 
     Public Sub Write(ByVal data() As Byte)
         If Not IsNothing(data) Then
-            ' Each chunk gets its own buffer and plays once from the start without looping. Stop,
-            ' Volume and Dispose act only on the newest buffer.
+            ' Each chunk gets its own buffer and plays once from the start without looping. The
+            ' previous chunk's buffer is released first, so Stop, Volume and Dispose act on the only one.
+            _playbackBuffer.Dispose()
             _playbackBuffer = New SecondaryBuffer(playbackBufferDescription, _device)
             _playbackBuffer.Write(0, data, 0)
             _playbackBuffer.Play(0, 0)

@@ -21,6 +21,7 @@ Public Class UDTClient
 
     Public arrayUDTConnect() As strucUDTConnect                         '连接信息变量组
 
+    Private ReadOnly LockGate As New Object                             '缓存锁的测试与设置在它之下进行
     Public Const UDP_MAXRETRIES As Byte = 6                             '表示ACK的最大重试次数
     Const SEND_SYN_GAP As Short = 2000                                  '表示保持连接存活，发送间隔(单位ms)
     Const MAX_WAIT_SYN As Short = 10000                                 '表示最大的建立连接等待时间
@@ -33,11 +34,11 @@ Public Class UDTClient
     ''' <summary>
     ''' UDTClient构造器
     ''' </summary>
-    ''' <param name="LocalPort">监听端口,送0表示只有客户端</param>
+    ''' <param name="LocalPort">监听端口,送0表示只有客户端(由系统选一个端口)</param>
     ''' <remarks></remarks>
     Sub New(Optional ByVal LocalPort As Integer = 0)
         timerRefresh = New Timers.Timer
-        If LocalPort > 0 Then
+        If LocalPort >= 0 Then
             udtClient = New UdpClient(LocalPort)
             timerRefresh.Interval = 500                     '定时0.5秒执行一次，用于保持连接存活等
             timerRefresh.Start()
@@ -51,6 +52,22 @@ Public Class UDTClient
             ThreadSend = New Thread(AddressOf Me.SendMessagesThread)          '发送线程，用于发送数据
             ThreadSend.Start()
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Waits until a buffer lock is free and takes it. The test and the set happen under LockGate,
+    ''' so two threads never take the same lock together.
+    ''' </summary>
+    Private Sub WaitAndLock(ByRef bolLocked As Boolean)
+        Do
+            SyncLock LockGate
+                If Not bolLocked Then
+                    bolLocked = True
+                    Return
+                End If
+            End SyncLock
+            Thread.Sleep(1)
+        Loop
     End Sub
 
     ''' <summary>
@@ -101,10 +118,7 @@ Public Class UDTClient
         Dim bytSend As Byte() = UDPSendBuffer.Buffer(0).Buffer
         Dim epSendnation As IPEndPoint = UDPSendBuffer.Buffer(0).IPEP               '目标
         '锁定
-        Do While UDPSendBuffer.Locked = True
-            Thread.Sleep(1)
-        Loop
-        UDPSendBuffer.Locked = True
+        WaitAndLock(UDPSendBuffer.Locked)
         If UDPSendBuffer.Buffer.Length <= 1 Then                   '删除掉第1个连接信息
             UDPSendBuffer.Buffer = Nothing
         Else
@@ -129,10 +143,7 @@ Public Class UDTClient
         Dim arrayPackID() As Byte                       '包ID转换
         Dim intSentUDP_SWindowCount As Integer          '已发送窗口个数
         With arrayUDTConnect(intUDTConnectID)
-            Do While .SendBuffer.Locked = True
-                Thread.Sleep(1)
-            Loop
-            .SendBuffer.Locked = True
+            WaitAndLock(.SendBuffer.Locked)
             '发送的流程中，第i个连接只发送一个数据包,所以这里只要找到第一个可以发送的包发走就行了
             Dim eACKTimeOutResult As ACKTimeOutResult '定义进行ACK超时处理后的动作，动作表示是否应该再次发送该ACK包，或者断掉再重新建立连接，又或者继续等待
             For iSendBufferPack As Integer = 0 To .SendBuffer.Buffer.Count - 1    '发送缓存里的包，挨个判断
@@ -159,10 +170,7 @@ Public Class UDTClient
                                     .SendBuffer.Locked = False
                                     '重新建立连接
                                     CreatLink(intUDTConnectID, CreatLinkType.ReCreatLink)
-                                    Do While .SendBuffer.Locked = True
-                                        Thread.Sleep(1)
-                                    Loop
-                                    .SendBuffer.Locked = True
+                                    WaitAndLock(.SendBuffer.Locked)
                                     Exit For
                             End Select
                         End If
@@ -220,10 +228,7 @@ Public Class UDTClient
                                     .SendBuffer.Locked = False
                                     '重新建立连接
                                     CreatLink(intUDTConnectID, CreatLinkType.ReCreatLink)
-                                    Do While .SendBuffer.Locked = True
-                                        Thread.Sleep(1)
-                                    Loop
-                                    .SendBuffer.Locked = True
+                                    WaitAndLock(.SendBuffer.Locked)
                                     Exit For
                             End Select
                         Next iSendWindowPack
@@ -319,6 +324,9 @@ SendPack:
         Dim epSender As IPEndPoint = New IPEndPoint(IPAddress.Any, 0)
         Do While True
             Try
+                ' A failed Receive leaves the endpoint as it was, so it is cleared first: the reset
+                ' below must not be taken for the previous sender's.
+                epSender = New IPEndPoint(IPAddress.Any, 0)
                 If udtClient.Client.Poll(-1, SelectMode.SelectRead) Then
                     Dim bytReceive As Byte() = udtClient.Receive(epSender)          '阻塞线程直到收到一个数据包
                     '将包添加到待处理区
@@ -364,10 +372,7 @@ SendPack:
     Private Sub FixDataInSendBuffer(ByVal intUDTConnectID As Integer)
         Dim strucSend As strucNetBufferInfo        '临时变量，准备组发送包
         With arrayUDTConnect(intUDTConnectID)
-            Do While .SendBuffer.Locked = True
-                Thread.Sleep(1)
-            Loop
-            .SendBuffer.Locked = True
+            WaitAndLock(.SendBuffer.Locked)
             '发送缓存所有设为非窗口内
             If Not IsNothing(.SendBuffer.Buffer) Then
                 For iSendBufferPack As Integer = 0 To .SendBuffer.Buffer.Count - 1
@@ -394,10 +399,7 @@ SendPack:
         Dim intUDTConnectID As Integer = GetUDTConnectID(RemoteIpEndPoint)        '获取当前TargetIPEndPoint的ID，不存在为-1
         If intUDTConnectID >= 0 Then                            '如果已有UDT连接
             With arrayUDTConnect(intUDTConnectID)
-                Do While .SendBuffer.Locked = True
-                    Thread.Sleep(1)
-                Loop
-                .SendBuffer.Locked = True
+                WaitAndLock(.SendBuffer.Locked)
                 '清空发送缓存
                 If Not IsNothing(.SendBuffer.Buffer) Then
                     .SendBuffer.Buffer.Clear()
@@ -418,10 +420,7 @@ SendPack:
     ''' <param name="epSender"></param>
     ''' <remarks></remarks>
     Private Sub WriteReceiveBuffer(ByVal arrayReceive As Byte(), ByVal epSender As IPEndPoint)
-        Do While ReceiveBuffer.Locked = True
-            Thread.Sleep(1)
-        Loop
-        ReceiveBuffer.Locked = True
+        WaitAndLock(ReceiveBuffer.Locked)
         If IsNothing(ReceiveBuffer.Buffer) Then
             ReDim ReceiveBuffer.Buffer(0)
         Else
@@ -467,10 +466,7 @@ SendPack:
         Dim uint32PackID As UInt32
         Dim intUDTConnectID As Integer
 
-        Do While ReceiveBuffer.Locked = True
-            Thread.Sleep(1)
-        Loop
-        ReceiveBuffer.Locked = True
+        WaitAndLock(ReceiveBuffer.Locked)
         '读取第1个包中的信息
         If ReceiveBuffer.Buffer(0).Buffer.Length < 6 Then
             ReceiveBuffer.Locked = False
@@ -531,10 +527,7 @@ SendPack:
                                                         .udp_rexmt = UDP_MINRXT
                                                     End If
                                                 End If
-                                                Do While .SendBuffer.Locked = True
-                                                    Thread.Sleep(1)
-                                                Loop
-                                                .SendBuffer.Locked = True
+                                                WaitAndLock(.SendBuffer.Locked)
                                                 .UDP_SWindow.Remove(.UDP_SWindow.Item(i))           '收到ACK后移除该发送窗元素
                                                 .SendBuffer.Locked = False
                                                 Exit For
@@ -543,10 +536,7 @@ SendPack:
                                         '收到ACK后移除发送缓存中的包
                                         For i As Integer = 0 To .SendBuffer.Buffer.Count - 1
                                             If .SendBuffer.Buffer.Item(i).PackID = uint32PackID And .SendBuffer.Buffer.Item(i).InWindow Then
-                                                Do While .SendBuffer.Locked = True
-                                                    Thread.Sleep(1)
-                                                Loop
-                                                .SendBuffer.Locked = True
+                                                WaitAndLock(.SendBuffer.Locked)
                                                 .SendBuffer.Buffer.Remove(.SendBuffer.Buffer.Item(i))           '收到ACK后移除该发送缓存元素
                                                 .SendBuffer.Locked = False
                                                 Exit For
@@ -633,10 +623,7 @@ SendPack:
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub DeleteFirstReceiveData()
-        Do While ReceiveBuffer.Locked = True
-            Thread.Sleep(1)
-        Loop
-        ReceiveBuffer.Locked = True
+        WaitAndLock(ReceiveBuffer.Locked)
         If Not IsNothing(ReceiveBuffer.Buffer) Then
             If ReceiveBuffer.Buffer.Length <= 1 Then                   '删除掉第1个连接信息
                 ReceiveBuffer.Buffer = Nothing
@@ -679,10 +666,12 @@ SendPack:
         Dim strucReceiveBuffer As New strucNetBufferInfo
         strucReceiveBuffer.Buffer = arrayReceive
         strucReceiveBuffer.IPEP = epSender
-        If IsNothing(ReceiveDataBuffer) Then
-            ReceiveDataBuffer = New List(Of strucNetBufferInfo)
-        End If
-        ReceiveDataBuffer.Add(strucReceiveBuffer)       '返回数据格式
+        SyncLock LockGate                               'Receive takes from the list on another thread
+            If IsNothing(ReceiveDataBuffer) Then
+                ReceiveDataBuffer = New List(Of strucNetBufferInfo)
+            End If
+            ReceiveDataBuffer.Add(strucReceiveBuffer)       '返回数据格式
+        End SyncLock
     End Sub
 
     ''' <summary>
@@ -697,10 +686,12 @@ SendPack:
         Do While True
             If Not IsNothing(ReceiveDataBuffer) Then
                 If ReceiveDataBuffer.Count > 0 Then
-                    strucReceiveBuffer = ReceiveDataBuffer(0)
-                    remoteEP = strucReceiveBuffer.IPEP        '发送者终端
-                    bytReceive = strucReceiveBuffer.Buffer    '接收内容
-                    ReceiveDataBuffer.Remove(strucReceiveBuffer)    '清除第一个内容
+                    SyncLock LockGate
+                        strucReceiveBuffer = ReceiveDataBuffer(0)
+                        remoteEP = strucReceiveBuffer.IPEP        '发送者终端
+                        bytReceive = strucReceiveBuffer.Buffer    '接收内容
+                        ReceiveDataBuffer.Remove(strucReceiveBuffer)    '清除第一个内容
+                    End SyncLock
                     Return bytReceive
                 Else                    '队列中为空，增加数据包的获取等待时间
                     Thread.Sleep(10)
@@ -813,11 +804,8 @@ SendPack:
         '检查缓存
         Dim byteSend() As Byte
         Dim arrayPackID() As Byte
-        Do While UDPSendBuffer.Locked = True
-            Thread.Sleep(1)
-        Loop
         '加锁
-        UDPSendBuffer.Locked = True
+        WaitAndLock(UDPSendBuffer.Locked)
         If IsNothing(arraySend) Then
             ReDim byteSend(5)           '改为不定长，并去除长度位
         Else
@@ -883,11 +871,8 @@ SendPack:
         Dim strucSend As strucNetBufferInfo
         With arrayUDTConnect(intUDTConnectID)
             '检查缓存
-            Do While .SendBuffer.Locked = True
-                Thread.Sleep(1)
-            Loop
             '加锁
-            .SendBuffer.Locked = True
+            WaitAndLock(.SendBuffer.Locked)
             If IsNothing(arraySend) Then
                 ReDim byteSend(5)           '改为不定长，并去除长度位
             Else
@@ -1032,7 +1017,8 @@ SendPack:
         Try
             Dim i As Integer
             If Not IsNothing(arrayUDTConnect) Then
-                For i = 0 To arrayUDTConnect.Length - 1
+                ' Backwards, because a connection deleted below shifts only the ones already checked.
+                For i = arrayUDTConnect.Length - 1 To 0 Step -1
                     With arrayUDTConnect(i)
                         If .ConnectType = ConnectType.Sender Then
                             '连接方：空闲超过2秒则在已建立连接时发送保活SYN包
