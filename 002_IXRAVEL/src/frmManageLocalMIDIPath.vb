@@ -65,10 +65,15 @@ Public Class frmManageLocalMIDIPath
 
         FolderDialog.Description = """浏览文件夹""-本地MIDI目录"
         ' Defaults to a MIDI folder beside the executable, created if missing, so the dialog
-        ' always opens on an existing path.
+        ' opens on an existing path. Where the program's folder may not be written to, the
+        ' dialog opens on its own default instead.
         defaultPath = System.IO.Path.GetDirectoryName(Application.ExecutablePath) & "\MIDI"
         If Dir(defaultPath, vbDirectory) = "" Then
-            MkDir(defaultPath)
+            Try
+                MkDir(defaultPath)
+            Catch ex As Exception
+                defaultPath = ""
+            End Try
         End If
         FolderDialog.SelectedPath = defaultPath
 
