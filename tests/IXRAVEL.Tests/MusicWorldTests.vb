@@ -207,9 +207,7 @@ Public Class MusicWorldTests
     Public Sub RoomAttributesPacketEndsWithTheRemarks()
         Dim erin As clsNet = Srv.Client("erin")
         RoomInfo(erin, "1;2;0")
-        Dim free As New Net.Sockets.UdpClient(0)
-        Dim port As Integer = CType(free.Client.LocalEndPoint, Net.IPEndPoint).Port
-        free.Close()
+        Dim port As Integer = StandInServer.FreePort()
         Dim peer As New IXRAVEL_UDT.UDTClient(port)
         Dim server As Net.IPEndPoint = erin.ServerIPEndPoint
         Dim f As New frmRoomAttribute With {.intRoomID = 201}
@@ -222,11 +220,8 @@ Public Class MusicWorldTests
                     f.txtRoomRemarks.Text = "欢迎光临"
                     StandInServer.CallPrivate(f, "btnSave_Click", Nothing, EventArgs.Empty)
                 End Sub)
-            Dim reader = Threading.Tasks.Task.Run(Sub()
-                                                      Dim from As Net.IPEndPoint = Nothing
-                                                      msg = peer.Receive(from)
-                                                  End Sub)
-            Assert.True(reader.Wait(15000))
+            msg = StandInServer.ReceiveOne(peer)
+            Assert.NotNull(msg)
         Finally
             erin.ServerIPEndPoint = server
             f.Close()

@@ -88,6 +88,23 @@ Public Class StandInServer
         Return target.GetType.GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(target, args)
     End Function
 
+    ''' <summary>一个此刻空闲的本机 UDP 端口(给另起的 UDT 端点用)</summary>
+    Public Shared Function FreePort() As Integer
+        Using free As New Net.Sockets.UdpClient(0)
+            Return CType(free.Client.LocalEndPoint, Net.IPEndPoint).Port
+        End Using
+    End Function
+
+    ''' <summary>peer 收到的第一条消息；15 秒内没有则为 Nothing</summary>
+    Public Shared Function ReceiveOne(ByVal peer As IXRAVEL_UDT.UDTClient) As Byte()
+        Dim got As Byte() = Nothing
+        Threading.Tasks.Task.Run(Sub()
+                                     Dim from As Net.IPEndPoint = Nothing
+                                     got = peer.Receive(from)
+                                 End Sub).Wait(15000)
+        Return got
+    End Function
+
     ''' <summary>在 body 期间让程序的全局 IXRAVELNet 为 net(窗体经它组包发送)</summary>
     Public Shared Sub AsProgramClient(ByVal net As clsNet, ByVal body As Action)
         Dim old As clsNet = modMain.IXRAVELNet
@@ -260,20 +277,12 @@ Public Class NetworkTests
     ''' <summary>只作客户端的 UDT 端点(端口 0，由系统选端口)也能发送：对方收到数据</summary>
     <Fact>
     Public Sub ClientOnlyUDTEndPointSends()
-        Dim free As New Net.Sockets.UdpClient(0)
-        Dim port As Integer = CType(free.Client.LocalEndPoint, Net.IPEndPoint).Port
-        free.Close()
+        Dim port As Integer = StandInServer.FreePort()
         Dim peer As New IXRAVEL_UDT.UDTClient(port)
         Dim client As New IXRAVEL_UDT.UDTClient(0)
         Try
             Assert.Equal(3, client.Send({7, 8, 9}, 3, New Net.IPEndPoint(Net.IPAddress.Loopback, port)))
-            Dim got As Byte() = Nothing
-            Dim reader = Threading.Tasks.Task.Run(Sub()
-                                                      Dim from As Net.IPEndPoint = Nothing
-                                                      got = peer.Receive(from)
-                                                  End Sub)
-            Assert.True(reader.Wait(15000))
-            Assert.Equal(New Byte() {7, 8, 9}, got)
+            Assert.Equal(New Byte() {7, 8, 9}, StandInServer.ReceiveOne(peer))
         Finally
             client.Close()
             peer.Close()
