@@ -53,7 +53,6 @@ Public Class clsNet
     Public Event ReceivedP2PText(ByVal ReceivedP2PTextInfo As strucReceivedP2PTextInfo)
     Public Event UpdateClient()
 
-    Public Const MainCodeMemberShip As Byte = 1                 '主码：与服务器
     Public Const MainCodeP2P As Byte = 2                        '主码：房间成员之间
 
     ''' <summary>
@@ -250,7 +249,7 @@ Public Class clsNet
         Else
             pw.AddBytes(MusicWorld.CurrentUserInfo.SessionKey)
         End If
-        SendToServer(MainCodeMemberShip, NetSubCode.Status, pw.ToArray, False)
+        SendToServer(ModuleID.MemberShip, NetSubCode.Status, pw.ToArray, False)
     End Sub
 
     Private Sub WriteVersion(ByVal pw As PacketWriter)
@@ -371,7 +370,7 @@ Public Class clsNet
     ''' </summary>
     Private Sub HandleMessage(ByVal bytReceive() As Byte, ByVal epSender As IPEndPoint)
         Dim pr As New PacketReader(bytReceive, 2)
-        If bytReceive(0) = MainCodeMemberShip Then
+        If bytReceive(0) = ModuleID.MemberShip Then
             If Not epSender.Equals(ServerIPEndPoint) Then Exit Sub         '主码1只接受服务器发来的
             If bytReceive(1) = NetSubCode.Status Then evtServerAnswer.Set()
             Select Case bytReceive(1)
@@ -494,7 +493,7 @@ Public Class clsNet
         MusicWorld.LoginServerStatus = -10
         timerLogin.Stop()
         timerLogin.Start()
-        SendToServer(MainCodeMemberShip, NetSubCode.Login, pw.ToArray, False)
+        SendToServer(ModuleID.MemberShip, NetSubCode.Login, pw.ToArray, False)
     End Sub
 
     Private Sub timerLogin_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles timerLogin.Tick
@@ -546,7 +545,7 @@ Public Class clsNet
             ResetLoginState()
             Exit Sub
         End If
-        SendToServer(MainCodeMemberShip, NetSubCode.Logout, MusicWorld.CurrentUserInfo.SessionKey, False)
+        SendToServer(ModuleID.MemberShip, NetSubCode.Logout, MusicWorld.CurrentUserInfo.SessionKey, False)
         timerLogout.Stop()
         timerLogout.Start()
     End Sub
@@ -586,7 +585,7 @@ Public Class clsNet
     ''' 本机NAT类型与服务器看到的地址
     ''' </summary>
     Public Sub RequestLocalNATType()
-        SendToServer(MainCodeMemberShip, NetSubCode.NATType, LocalEndPointPacket, False)
+        SendToServer(ModuleID.MemberShip, NetSubCode.NATType, LocalEndPointPacket, False)
     End Sub
 
     Private Function LocalEndPointPacket() As Byte()
@@ -612,7 +611,7 @@ Public Class clsNet
         pw.AddU16(CInt(strKey(0)))
         pw.AddU16(CInt(strKey(1)))
         pw.AddU16(CInt(strKey(2)))
-        SendToServer(MainCodeMemberShip, NetSubCode.RoomInfo, pw.ToArray, False)
+        SendToServer(ModuleID.MemberShip, NetSubCode.RoomInfo, pw.ToArray, False)
     End Sub
 
     Private Sub HandleRoomInfo(ByVal pr As PacketReader)
@@ -679,7 +678,7 @@ Public Class clsNet
         Dim bytLockCode() As Byte = Encrypt(Encoding.Unicode.GetBytes(strLockCode & ""), MusicWorld.CurrentUserInfo.SessionKey)
         pw.AddU8(bytLockCode.Length)
         pw.AddBytes(bytLockCode)
-        SendToServer(MainCodeMemberShip, NetSubCode.LoginRoom, pw.ToArray, False)
+        SendToServer(ModuleID.MemberShip, NetSubCode.LoginRoom, pw.ToArray, False)
     End Sub
 
     Private Sub HandleLoginRoom(ByVal pr As PacketReader)
@@ -821,7 +820,7 @@ Public Class clsNet
         If MusicWorld.CurrentUserInfo.RoomID <> 0 Then
             Dim pw As New PacketWriter
             pw.AddU16(MusicWorld.CurrentUserInfo.RoomID)
-            SendToServer(MainCodeMemberShip, NetSubCode.LogoutRoom, pw.ToArray, False)
+            SendToServer(ModuleID.MemberShip, NetSubCode.LogoutRoom, pw.ToArray, False)
         End If
         ResetRoomState()
     End Sub
@@ -943,7 +942,7 @@ Public Class clsNet
             pw.AddStr(ep.ToString)
         Next
         pw.AddBytes(BuildMessage(bytMainCode, bytSubCode, bytData))
-        SendToServer(MainCodeMemberShip, NetSubCode.ProxySend, pw.ToArray, bolUDPData)
+        SendToServer(ModuleID.MemberShip, NetSubCode.ProxySend, pw.ToArray, bolUDPData)
     End Sub
 
     ''' <summary>
@@ -1087,20 +1086,20 @@ Public Class clsNet
         Dim pw As New PacketWriter
         pw.AddU32(intMIDIID)
         pw.AddI64(dateEditTime.Ticks)
-        SendToServer(MainCodeMemberShip, NetSubCode.MIDIDetailsInfo, pw.ToArray, False)
+        SendToServer(ModuleID.MemberShip, NetSubCode.MIDIDetailsInfo, pw.ToArray, False)
     End Sub
 
     Public Sub RequestMIDIDynamicInfo(ByVal intMIDIID As Integer)
         Dim pw As New PacketWriter
         pw.AddU32(intMIDIID)
-        SendToServer(MainCodeMemberShip, NetSubCode.MIDIDynamicInfo, pw.ToArray, False)
+        SendToServer(ModuleID.MemberShip, NetSubCode.MIDIDynamicInfo, pw.ToArray, False)
     End Sub
 
     Public Sub RequestMIDIHighestScore(ByVal intMIDIID As Integer, ByVal intMemberID As Integer)
         Dim pw As New PacketWriter
         pw.AddU32(intMIDIID)
         pw.AddU32(intMemberID)
-        SendToServer(MainCodeMemberShip, NetSubCode.MIDIHighestScore, pw.ToArray, False)
+        SendToServer(ModuleID.MemberShip, NetSubCode.MIDIHighestScore, pw.ToArray, False)
     End Sub
 
     ''' <summary>
@@ -1112,7 +1111,7 @@ Public Class clsNet
         pw.AddU32(intMemberID)
         pw.AddU16(CInt(strHitRate))
         pw.AddU32(CInt(strScore))
-        SendToServer(MainCodeMemberShip, NetSubCode.SaveMIDIHighestScore, pw.ToArray, False)
+        SendToServer(ModuleID.MemberShip, NetSubCode.SaveMIDIHighestScore, pw.ToArray, False)
     End Sub
 
     ''' <summary>
