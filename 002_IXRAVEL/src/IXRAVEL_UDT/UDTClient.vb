@@ -484,13 +484,13 @@ SendPack:
             ReceiveBuffer.Locked = False
             DeleteFirstReceiveData()
             '过滤掉未知类型的包
-            If ePackType <> 0 And ePackType <> 2 And ePackType <> 1 And ePackType <> 3 Then
+            If ePackType <> PackType.UDPM_ACK And ePackType <> PackType.UDPM_DATA And ePackType <> PackType.UDPM_SYN And ePackType <> PackType.UDPM_UDPDATA Then
                 Exit Sub
             End If
             intUDTConnectID = GetUDTConnectID(epSender)
-            If ePackType <> 3 Then
+            If ePackType <> PackType.UDPM_UDPDATA Then
                 If intUDTConnectID < 0 Then           '如果是对方发过来的第一个握手包
-                    If ePackType = 1 And ePackSubType = 1 Then                  '等于对方发过来的第一个握手
+                    If ePackType = PackType.UDPM_SYN And ePackSubType = UDPM_SYN_Type.UDPM_SYN_ShackHand1 Then                  '等于对方发过来的第一个握手
                         If IsNothing(arrayUDTConnect) Then
                             ReDim arrayUDTConnect(0)
                         Else
@@ -503,15 +503,15 @@ SendPack:
                         If Not .StopReceive Then    '不是停止接收状态
                             '进行超时重连检查使用，记录包的接收时间
                             .LinkFreeStartTime = Now.Ticks
-                            If ePackType = 0 Or (ePackType = 1 And (ePackSubType = 1 Or ePackSubType = 2 Or ePackSubType = 5)) Or _
+                            If ePackType = PackType.UDPM_ACK Or (ePackType = PackType.UDPM_SYN And (ePackSubType = UDPM_SYN_Type.UDPM_SYN_ShackHand1 Or ePackSubType = UDPM_SYN_Type.UDPM_SYN_ShackHand2 Or ePackSubType = UDPM_SYN_Type.UDPM_SYN_Disconnect)) Or _
                                 (uint32PackID >= .UDP_RWindow_StartPackID And uint32PackID <= .UDP_RWindow_EndPackID) Then         '如果是ACK包或窗口中ID包或第一个链接包，为待处理包
-                                If ePackType = 2 Or ePackType = 1 Then 'DATA包或SYN包，需要回复ACK
+                                If ePackType = PackType.UDPM_DATA Or ePackType = PackType.UDPM_SYN Then 'DATA包或SYN包，需要回复ACK
                                     SendUDPM_ACK(intUDTConnectID, uint32PackID)                '回复ack包
                                     .UDP_RWindow_StartPackID = uint32PackID + 1
                                     .UDP_RWindow_EndPackID = uint32PackID + 1
                                 End If
                                 Select Case ePackType
-                                    Case 0          'ACK包
+                                    Case PackType.UDPM_ACK          'ACK包
                                         For i As Integer = 0 To .UDP_SWindow.Count - 1
                                             If .UDP_SWindow.Item(i).SendPackID = uint32PackID Then
                                                 .NetSpeed = (.NetSpeed + (Now.Ticks - .UDP_SWindow.Item(i).SendTime)) \ 2      '计算速度，取前后2次的平均值
@@ -542,32 +542,32 @@ SendPack:
                                                 Exit For
                                             End If
                                         Next
-                                    Case 1          'SYN包
+                                    Case PackType.UDPM_SYN          'SYN包
                                         '处理握手，保活，断连与重连
                                         Select Case ePackSubType
-                                            Case 1  '第一次握手包
+                                            Case UDPM_SYN_Type.UDPM_SYN_ShackHand1  '第一次握手包
                                                 HandelFistShakeHands(intUDTConnectID, epSender)
-                                            Case 2  '第二次握手包
+                                            Case UDPM_SYN_Type.UDPM_SYN_ShackHand2  '第二次握手包
                                                 If .LinkState = LinkState.UDPM_INIT Then
                                                     SendUDPM_SYN(intUDTConnectID, UDPM_SYN_Type.UDPM_SYN_ShackHand3, False) '给发送方发第3次握手包
                                                     .LinkState = LinkState.UDPM_FIN            '设置为FIN，已建立连接
                                                     .ReLinkTimes = 0
                                                 End If
-                                            Case 3  '第三次握手包  
+                                            Case UDPM_SYN_Type.UDPM_SYN_ShackHand3  '第三次握手包  
                                                 If .LinkState = LinkState.UDPM_SYN Then
                                                     .LinkState = LinkState.UDPM_FIN            '设置为FIN，已建立连接
                                                 End If
-                                            Case 4  '保活
+                                            Case UDPM_SYN_Type.UDPM_SYN_Live  '保活
                                                 If .LinkState <> LinkState.UDPM_FIN Then    '如果已建立连接则直接忽略
                                                     SendUDPM_SYN(intUDTConnectID, UDPM_SYN_Type.UDPM_SYN_Reconnect, False) '给发送方发重连请求包
                                                 End If
-                                            Case 5  '断连
+                                            Case UDPM_SYN_Type.UDPM_SYN_Disconnect  '断连
                                                 DeleteUDTConnect(epSender)
-                                            Case 6  '重连
+                                            Case UDPM_SYN_Type.UDPM_SYN_Reconnect  '重连
                                                 '需要重连
                                                 CreatLink(intUDTConnectID, CreatLinkType.ReCreatLink)
                                         End Select
-                                    Case 2          'DATA包
+                                    Case PackType.UDPM_DATA          'DATA包
                                         HandleReceiveDataPack(bytData, epSender)
                                 End Select
                             ElseIf uint32PackID < .UDP_RWindow_StartPackID Then
