@@ -1023,7 +1023,7 @@ Public Class clsNet
             Catch ex As Exception
                 guidDevice = devices(0).DriverGuid
             End Try
-            VoiceCapture = New CaptureAndPlayAudio.CaptureAudioDevice(guidDevice, CInt(VoiceEncoder.Frame_Size))
+            VoiceCapture = New CaptureAndPlayAudio.CaptureAudioDevice(guidDevice, VoiceEncoder.Frame_Size)
             VoiceCapture.Start()
         Catch ex As Exception
             Debug.Print(Now() & " clsNet.StartVoice," & ex.Message)
@@ -1070,7 +1070,7 @@ Public Class clsNet
                 Catch ex As Exception
                     guidDevice = devices(0).DriverGuid
                 End Try
-                VoicePlay = New CaptureAndPlayAudio.PlayAudioDevice(guidDevice, hWndVoiceOwner, CInt(VoiceDecoder.Frame_Size))
+                VoicePlay = New CaptureAndPlayAudio.PlayAudioDevice(guidDevice, hWndVoiceOwner, VoiceDecoder.Frame_Size)
             End If
             VoicePlay.Write(VoiceDecoder.Decode(bytSpeex))
         Catch ex As Exception
