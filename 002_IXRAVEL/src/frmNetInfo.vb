@@ -357,8 +357,6 @@ Public Class frmNetInfo
     Dim objColumn As DataColumn
     Dim dtSourceCanSort As DataTable
     Dim tmpSelectedRowsIndex As Integer
-    Dim tmpID As Integer
-    Dim tmpP2PUDTNetSpeed As Integer
     '显示UDT连接信息
     If Me.dgUDTConnect.SelectedRows.Count > 0 Then '记住当前行
       tmpSelectedRowsIndex = Me.dgUDTConnect.SelectedRows(0).Index
@@ -413,7 +411,7 @@ Public Class frmNetInfo
             arrID = IXRAVELNet.GetUserArrayIDFromIPEndPoint(IXRAVELNet.UDPClient.arrayUDTConnect(I).TargetIPEndPoint)
             If arrID >= 0 Then
               dtSourceCanSort.Rows(dtSourceCanSort.Rows.Count - 1)("NickName") = IXRAVELNet.MusicWorld.UserInfo(arrID).NickName
-              tmpP2PUDTNetSpeed = IXRAVELNet.GetP2PUDTSpeed(IXRAVELNet.UDPClient.arrayUDTConnect(I).TargetIPEndPoint)
+              IXRAVELNet.GetP2PUDTSpeed(IXRAVELNet.UDPClient.arrayUDTConnect(I).TargetIPEndPoint)
             Else
               If IXRAVELNet.UDPClient.arrayUDTConnect(I).TargetIPEndPoint.Equals(IXRAVELNet.ServerIPEndPoint) Then
                 dtSourceCanSort.Rows(dtSourceCanSort.Rows.Count - 1)("NickName") = "服务器"
@@ -514,7 +512,6 @@ Public Class frmNetInfo
     If Not IsNothing(IXRAVELNet.MusicWorld.UserInfo) Then
       For I = 0 To IXRAVELNet.MusicWorld.UserInfo.Length - 1
         With IXRAVELNet.MusicWorld.UserInfo(I)
-          If Not IsNothing(IXRAVELNet.UDPClient) Then tmpID = IXRAVELNet.UDPClient.GetUDTConnectID(.P2PUserEP)
           ' The current user's own entry is skipped by comparing only the first endpoint of each
           ' user. Without the current user's endpoints no entry is the user's own.
           If IsNothing(IXRAVELNet.MusicWorld.CurrentUserInfo.UserEP) OrElse Not .UserEP(0).Equals(IXRAVELNet.MusicWorld.CurrentUserInfo.UserEP(0)) Then
