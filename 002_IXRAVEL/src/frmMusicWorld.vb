@@ -1265,7 +1265,7 @@ Public Class frmMusicWorld
         HBytes.CopyTo(TBytes, intIdxPosition)
         intIdxPosition = intIdxPosition + HBytes.Length
 
-        IXRAVELNet.SendToServer(1, 18, TBytes, False)
+        IXRAVELNet.SendToServer(ModuleID.MemberShip, NetSubCode.KickOutRoom, TBytes, False)
     End Sub
 
     Private Sub AppointRoomMic(ByVal sender As Object, ByVal e As EventArgs)
@@ -1321,7 +1321,7 @@ Public Class frmMusicWorld
         HBytes.CopyTo(TBytes, intIdxPosition)
         intIdxPosition = intIdxPosition + HBytes.Length
 
-        IXRAVELNet.SendToServer(1, 17, TBytes, False)
+        IXRAVELNet.SendToServer(ModuleID.MemberShip, NetSubCode.RoomMic, TBytes, False)
     End Sub
 
     Private Sub AppointRoomMIDI(ByVal sender As Object, ByVal e As EventArgs)
@@ -1368,7 +1368,7 @@ Public Class frmMusicWorld
         HBytes.CopyTo(TBytes, intIdxPosition)
         intIdxPosition = intIdxPosition + HBytes.Length
 
-        IXRAVELNet.SendToServer(1, 16, TBytes, False)
+        IXRAVELNet.SendToServer(ModuleID.MemberShip, NetSubCode.RoomMIDI, TBytes, False)
     End Sub
 
     Private Sub AppointRoomManager(ByVal sender As Object, ByVal e As EventArgs)
@@ -1407,7 +1407,7 @@ Public Class frmMusicWorld
         HBytes.CopyTo(TBytes, intIdxPosition)
         intIdxPosition = intIdxPosition + HBytes.Length
 
-        IXRAVELNet.SendToServer(1, 15, TBytes, False)
+        IXRAVELNet.SendToServer(ModuleID.MemberShip, NetSubCode.RoomManager, TBytes, False)
     End Sub
 
     Private Sub DisplayUserInfo(ByVal sender As Object, ByVal e As EventArgs)

@@ -201,7 +201,7 @@ Public Class frmRoomAttribute
         bytTempData.CopyTo(bytData, intPosition)
         intPosition += bytTempData.Length
 
-        IXRAVELNet.SendToServer(1, 9, bytData, False)
+        IXRAVELNet.SendToServer(ModuleID.MemberShip, clsNet.NetSubCode.LockRoom, bytData, False)
 
         '立即向服务器请求房间信息，更新缓冲区
         IXRAVELNet.RequestRoomInfo(CStr(Me.GetRoomIDString(Me.intRoomID)))
@@ -289,7 +289,7 @@ Public Class frmRoomAttribute
         bytTempData.CopyTo(bytData, intPosition)
         intPosition += bytTempData.Length
 
-        IXRAVELNet.SendToServer(1, 10, bytData, False)
+        IXRAVELNet.SendToServer(ModuleID.MemberShip, clsNet.NetSubCode.RoomAttribute, bytData, False)
 
         IXRAVELNet.RequestRoomInfo(CStr(Me.GetRoomIDString(Me.intRoomID)))
 
@@ -335,7 +335,7 @@ Public Class frmRoomAttribute
             bytTempData.CopyTo(bytData, intPosition)
             intPosition += bytTempData.Length
 
-            IXRAVELNet.SendToServer(1, 11, bytData, False)
+            IXRAVELNet.SendToServer(ModuleID.MemberShip, clsNet.NetSubCode.AddMasterAgent, bytData, False)
 
             IXRAVELNet.RequestRoomInfo(CStr(Me.GetRoomIDString(Me.intRoomID)))
 
@@ -389,7 +389,7 @@ Public Class frmRoomAttribute
         bytTempData.CopyTo(bytData, intPosition)
         intPosition += bytTempData.Length
 
-        IXRAVELNet.SendToServer(1, 12, bytData, False)
+        IXRAVELNet.SendToServer(ModuleID.MemberShip, clsNet.NetSubCode.DeleteMasterAgent, bytData, False)
 
         IXRAVELNet.RequestRoomInfo(CStr(Me.GetRoomIDString(Me.intRoomID)))
 

@@ -166,6 +166,6 @@ Public Class frmUserInfo
         buf.CopyTo(sendBuf, intOffset)
         intOffset += buf.Length
 
-        IXRAVELNet.SendToServer(ModuleID.MemberShip, 13, sendBuf, False)
+        IXRAVELNet.SendToServer(ModuleID.MemberShip, clsNet.NetSubCode.EditUserInfo, sendBuf, False)
     End Sub
 End Class
