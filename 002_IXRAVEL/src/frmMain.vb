@@ -24,7 +24,7 @@ Public Class frmMain
     Public Sub OpenMIDI(ByVal strFileName As String)
         ' The sprite arrays are emptied before the empty-path check, so even an empty name clears
         ' the falling-note display.
-        MidiPlayer.PlayStatus = 0
+        MidiPlayer.PlayStatus = MidiPlayStatus.Stopped
         arraySprite = New stucNoteSprite() {} '清空音符群
 
         arrayNoteOnSprite = New stucNoteSprite() {}
@@ -713,8 +713,8 @@ EndLoop:
 
     Private Sub frmMain_FormClosing(ByVal snder As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
 
-        ' Status 1 is set to 0 before the player form is disposed.
-        If MidiPlayer.PlayStatus = 1 Then MidiPlayer.PlayStatus = 0
+        ' Playing is set to Stopped before the player form is disposed.
+        If MidiPlayer.PlayStatus = MidiPlayStatus.Playing Then MidiPlayer.PlayStatus = MidiPlayStatus.Stopped
         _frmMIDIPlayer.Dispose()
 
     End Sub
@@ -1158,8 +1158,8 @@ EndLoop:
     End Sub
 
     Private Sub LogoutMusicWorld(ByVal sender As Object, ByVal e As System.EventArgs)
-        ' Status 1 means logged in. Only then is logout sent and the login menu text restored.
-        If IXRAVELNet.MusicWorld.LoginServerStatus = 1 Then
+        ' Logout is sent and the login menu text restored only while logged in.
+        If IXRAVELNet.MusicWorld.LoginServerStatus = LoginServerStatusCode.登录成功 Then
 
             IXRAVELNet.LogoutServer()
             CType(ms.Items("NetMenu"), System.Windows.Forms.ToolStripMenuItem).DropDownItems.Item("EnterMusicWorldMenu").Text = "登录YOPOYA音乐世界"
@@ -1177,7 +1177,7 @@ EndLoop:
     End Sub
 
     Private Sub EnterMusicWorld(ByVal sender As Object, ByVal e As System.EventArgs)
-        If IXRAVELNet.MusicWorld.LoginServerStatus = 1 Then
+        If IXRAVELNet.MusicWorld.LoginServerStatus = LoginServerStatusCode.登录成功 Then
             _frmMusicWorld.Show()
             _frmMusicWorld.Focus()
             ' Under Mono the shown child can stay behind the player, which BringToFront alone does not lower.
@@ -1367,7 +1367,7 @@ EndLoop:
     End Sub
 
     Private Sub NetMenu_Opening(ByVal sender As Object, ByVal e As System.EventArgs)
-        If IXRAVELNet.MusicWorld.LoginServerStatus = 1 Then
+        If IXRAVELNet.MusicWorld.LoginServerStatus = LoginServerStatusCode.登录成功 Then
             CType(ms.Items("NetMenu"), System.Windows.Forms.ToolStripMenuItem).DropDownItems.Item("LogoutMusicWorldMenu").Enabled = True
         Else
             CType(ms.Items("NetMenu"), System.Windows.Forms.ToolStripMenuItem).DropDownItems.Item("LogoutMusicWorldMenu").Enabled = False
@@ -1375,7 +1375,7 @@ EndLoop:
     End Sub
 
     Private Sub MIDIResourcesMenu_Opening(ByVal sender As Object, ByVal e As System.EventArgs)
-        If IXRAVELNet.MusicWorld.LoginServerStatus = 1 Then
+        If IXRAVELNet.MusicWorld.LoginServerStatus = LoginServerStatusCode.登录成功 Then
             CType(CType(ms.Items("MIDIResourcesMenu"), System.Windows.Forms.ToolStripMenuItem).DropDownItems.Item("NetMIDIResourcesMenu"), System.Windows.Forms.ToolStripMenuItem).DropDownItems.Item("DownloadMIDIMenu").Enabled = True
             CType(CType(ms.Items("MIDIResourcesMenu"), System.Windows.Forms.ToolStripMenuItem).DropDownItems.Item("NetMIDIResourcesMenu"), System.Windows.Forms.ToolStripMenuItem).DropDownItems.Item("UploadMIDIMenu").Enabled = True
         Else

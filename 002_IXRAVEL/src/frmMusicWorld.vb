@@ -322,7 +322,7 @@ Public Class frmMusicWorld
 
     ''' <summary>
     ''' Polls every 500 ms after a request. A reply stops polling and builds the tree. After more
-    ''' than 10 whole seconds since the request, it gives up and sets ConnectServerStatus to 0.
+    ''' than 10 whole seconds since the request, it gives up and sets ConnectServerStatus to 连接超时.
     ''' Otherwise the request is sent again on each tick, so a silent server receives about twenty
     ''' requests.
     ''' </summary>
@@ -335,7 +335,7 @@ Public Class frmMusicWorld
                 Me.tviewRoomInfo.Cursor = System.Windows.Forms.Cursors.Default
             Else
                 If DateAndTime.DateDiff(DateInterval.Second, .MusicWorld.RequestRoomInfotime, DateAndTime.Now) > 10 Then
-                    .MusicWorld.ConnectServerStatus = 0
+                    .MusicWorld.ConnectServerStatus = ConnectServerStatusCode.连接超时
                     Me.timerRequestRoomInfo.Enabled = False
                     Me.tviewRoomInfo.Cursor = System.Windows.Forms.Cursors.Default
                 Else
