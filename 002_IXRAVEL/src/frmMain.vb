@@ -826,8 +826,8 @@ EndLoop:
         CurrentFileMenu.Name = "CurrentFileMenu"
         filemenu.DropDownItems.Add(CurrentFileMenu)
 
-        Dim exit1 As New System.Windows.Forms.ToolStripMenuItem("退出(&X)", Nothing, AddressOf ExitApp)
-        filemenu.DropDownItems.Add(exit1)
+        Dim exitmenu As New System.Windows.Forms.ToolStripMenuItem("退出(&X)", Nothing, AddressOf ExitApp)
+        filemenu.DropDownItems.Add(exitmenu)
 
         Dim trackmenu As New System.Windows.Forms.ToolStripMenuItem("音轨")
         trackmenu.Name = "TrackMenu"
@@ -1038,22 +1038,22 @@ EndLoop:
     End Sub
 
     Private Sub WriteCurrentFileMenu()
-        Dim filemenu1 As System.Windows.Forms.ToolStripMenuItem
-        filemenu1 = CType(ms.Items("FileMenu"), System.Windows.Forms.ToolStripMenuItem)
-        Dim currentmenu1 As System.Windows.Forms.ToolStripMenuItem
-        currentmenu1 = CType(filemenu1.DropDownItems.Item("CurrentFileMenu"), System.Windows.Forms.ToolStripMenuItem)
-        currentmenu1.DropDownItems.Clear()
-        Dim new_string As String
+        Dim filemenu As System.Windows.Forms.ToolStripMenuItem
+        filemenu = CType(ms.Items("FileMenu"), System.Windows.Forms.ToolStripMenuItem)
+        Dim currentfilemenu As System.Windows.Forms.ToolStripMenuItem
+        currentfilemenu = CType(filemenu.DropDownItems.Item("CurrentFileMenu"), System.Windows.Forms.ToolStripMenuItem)
+        currentfilemenu.DropDownItems.Clear()
+        Dim strFile As String
 
-        new_string = ""
+        strFile = ""
 
         ' Recent files live in registry slots 1 to 5. Only paths that still exist on disk are
         ' listed.
         For i As Integer = 1 To 5
-            new_string = GetSetting("IXRAVEL", "CurrentFile", CStr(i), "")
-            If new_string <> "" Then
-                If Dir(new_string, FileAttribute.Normal) <> "" Then
-                    currentmenu1.DropDownItems.Add(new_string, Nothing, AddressOf OpenCurrentFile)
+            strFile = GetSetting("IXRAVEL", "CurrentFile", CStr(i), "")
+            If strFile <> "" Then
+                If Dir(strFile, FileAttribute.Normal) <> "" Then
+                    currentfilemenu.DropDownItems.Add(strFile, Nothing, AddressOf OpenCurrentFile)
                 End If
             End If
         Next
