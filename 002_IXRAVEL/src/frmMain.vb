@@ -110,46 +110,46 @@ Public Class frmMain
 
         Dim intNoteColor As Integer
 
-        Dim intArea As Integer
         Dim intTrack As Integer
+        Dim intChannel As Integer
 
         ' Instrument names in General MIDI program order, indexed by the numbers in
         ' usedInstrument. The trailing comma leaves one empty last element.
         Dim InstrumentToVoice() As String = "三角钢琴,亮音钢琴,三角电钢琴,酒吧钢琴,电钢琴1,电钢琴2,大键琴,古钢琴,钢片琴,铁琴,音乐盒,抖音琴,立奏木琴,柔音木琴,管钟,扬琴,爵士风琴,敲击风琴,摇滚风琴,教堂风琴,簧风琴,手风琴,口琴,探戈手风琴,古典吉他,民谣吉他,爵士电吉他,电吉他,闷音电吉他,浊音电吉他,变音电吉他,和音吉他,原音贝司,手弹电贝司,匹克电贝司,颤音贝司,重贝司1,重贝司2,合成贝司1,合成贝司2,小提琴,中提琴,大提琴,低音提琴,颤弓弦乐,弹拨弦乐,竖琴,定音鼓,弦乐合奏1,弦乐合奏2,合成弦乐1,合成弦乐2,(啊)诗歌,(喔)语音,合成人声,打击交响乐,小号,伸缩号,低音号,闷音小号,法国号,铜管乐,合成铜管1,合成铜管2,低音萨克管,中音萨克管,次中音萨克管,上低音萨克管,双簧管,英国管,低音管,单簧管,短笛,长笛,直笛,排笛,吹瓶声,尺八萧,笛哨声,陶笛,方波,锯齿波,诗歌,合成吹管,合成电吉他,人声键盘,五度合音,贝司前奏,新时代,温暖音,合音,合唱,弹弓,金属,光耀,横扫,雨声,音轨,水晶,大气,明亮,倩女幽影,发音,科幻,西塔琴,五弦琴,三味线,十三弦琴,卡利玛钟琴,苏格兰风笛,古提琴,唢呐,叮当铃,阿哥哥鼓,钢鼓,木块,日本太鼓,古高音鼓,合成鼓,钹,磨弦,呼吸,海浪,鸟鸣,电话,直升机,拍手,枪声,".Split(CChar(","))
         With IXRAVELMidiInfo.MidiInfo
-            For intArea = 0 To .TrackInfo.Length - 1
-                Dim trackmenuitem As New System.Windows.Forms.ToolStripMenuItem("音轨" & CStr(intArea), Nothing)
+            For intTrack = 0 To .TrackInfo.Length - 1
+                Dim trackmenuitem As New System.Windows.Forms.ToolStripMenuItem("音轨" & CStr(intTrack), Nothing)
                 trackmenu.DropDownItems.Add(trackmenuitem)
 
-                If IXRAVELMidiInfo.MidiInfo.TrackInfo(intArea).Title <> "" Then
+                If IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).Title <> "" Then
 
-                    trackmenuitem.Text = "音轨" & CStr(intArea) & "(" & IXRAVELMidiInfo.MidiInfo.TrackInfo(intArea).Title & ")"
+                    trackmenuitem.Text = "音轨" & CStr(intTrack) & "(" & IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).Title & ")"
 
                 End If
 
-                If IXRAVELMidiInfo.MidiInfo.TrackInfo(intArea).NoteNum > 0 Then
-                    trackmenuitem.Text = trackmenuitem.Text & " (" & CStr(IXRAVELMidiInfo.MidiInfo.TrackInfo(intArea).NoteNum) & "个音符)"
+                If IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).NoteNum > 0 Then
+                    trackmenuitem.Text = trackmenuitem.Text & " (" & CStr(IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).NoteNum) & "个音符)"
                 End If
 
-                If IXRAVELMidiInfo.MidiInfo.TrackInfo(intArea).Type > 0 Then
-                    If IXRAVELMidiInfo.MidiInfo.TrackInfo(intArea).Type = 2 Then
+                If IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).Type > 0 Then
+                    If IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).Type = 2 Then
                         trackmenuitem.Text += " 混轨"
                     End If
 
-                    ' Sixteen MIDI channels. intTrack is zero-based, so channel 10 is intTrack 9.
-                    For intTrack = 0 To 15
+                    ' Sixteen MIDI channels. intChannel is zero-based, so channel 10 is intChannel 9.
+                    For intChannel = 0 To 15
 
-                        If IXRAVELMidiInfo.MidiInfo.TrackInfo(intArea).usedChannel(intTrack).used Then
+                        If IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).usedChannel(intChannel).used Then
                             strInstrument = ""
                             bolYES = False
 
-                            Dim channelmenu As New System.Windows.Forms.ToolStripMenuItem("通道" & CStr(intTrack + 1), Nothing)
+                            Dim channelmenu As New System.Windows.Forms.ToolStripMenuItem("通道" & CStr(intChannel + 1), Nothing)
                             trackmenuitem.DropDownItems.Add(channelmenu)
 
                             ' usedInstrument ends in a comma, so the last split element is empty
                             ' and the loop stops at Length - 2. For example, "0,24," gives "0",
                             ' "24", "" and the loop reads indexes 0 and 1.
-                            Dim sendTools As String() = IXRAVELMidiInfo.MidiInfo.TrackInfo(intArea).usedChannel(intTrack).usedInstrument.Split(CChar(","))
+                            Dim sendTools As String() = IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).usedChannel(intChannel).usedInstrument.Split(CChar(","))
                             For i As Integer = 0 To sendTools.Length - 2
 
                                 ' The string index is converted to Integer implicitly. Text that
@@ -159,7 +159,7 @@ Public Class frmMain
                                 ' percussion channel, get the show/play/staff/pedal items. bolYES
                                 ' ensures one set per channel even when several such instruments
                                 ' appear.
-                                If "0,1,2,3,4,5,6,7,".IndexOf(sendTools(i) & ",") >= 0 And intTrack + 1 <> 10 And bolYES = False Then
+                                If "0,1,2,3,4,5,6,7,".IndexOf(sendTools(i) & ",") >= 0 And intChannel + 1 <> 10 And bolYES = False Then
 
                                     bolYES = True
 
@@ -167,15 +167,15 @@ Public Class frmMain
                                     ' The handlers read the first character as the track and the
                                     ' second as the channel, one hex digit each. This encoding
                                     ' holds only while both indexes stay below 16.
-                                    CType(chn_shownote, System.Windows.Forms.ToolStripMenuItem).Tag = Hex(intArea) & Hex(intTrack)
+                                    CType(chn_shownote, System.Windows.Forms.ToolStripMenuItem).Tag = Hex(intTrack) & Hex(intChannel)
                                     CType(chn_shownote, System.Windows.Forms.ToolStripMenuItem).CheckOnClick = True
                                     CType(chn_shownote, System.Windows.Forms.ToolStripMenuItem).Checked = True
-                                    IXRAVELMidiInfo.MidiInfo.TrackInfo(intArea).usedChannel(intTrack).showNote = True
+                                    IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).usedChannel(intChannel).showNote = True
                                     channelmenu.DropDownItems.Add(chn_shownote)
 
                                     Dim chn_playnote As Object
                                     chn_playnote = New System.Windows.Forms.ToolStripMenuItem("演奏音符", Nothing, AddressOf PlayChannelNote)
-                                    CType(chn_playnote, System.Windows.Forms.ToolStripMenuItem).Tag = Hex(intArea) & Hex(intTrack)
+                                    CType(chn_playnote, System.Windows.Forms.ToolStripMenuItem).Tag = Hex(intTrack) & Hex(intChannel)
                                     CType(chn_playnote, System.Windows.Forms.ToolStripMenuItem).CheckOnClick = True
                                     CType(chn_playnote, System.Windows.Forms.ToolStripMenuItem).Checked = True
                                     channelmenu.DropDownItems.Add(chn_playnote)
@@ -183,10 +183,10 @@ Public Class frmMain
 
                                     Dim chn_showstaff As Object
                                     chn_showstaff = New System.Windows.Forms.ToolStripMenuItem("显示五线谱", Nothing, AddressOf ShowChannelStaff)
-                                    CType(chn_showstaff, System.Windows.Forms.ToolStripMenuItem).Tag = Hex(intArea) & Hex(intTrack)
+                                    CType(chn_showstaff, System.Windows.Forms.ToolStripMenuItem).Tag = Hex(intTrack) & Hex(intChannel)
                                     CType(chn_showstaff, System.Windows.Forms.ToolStripMenuItem).CheckOnClick = True
                                     CType(chn_showstaff, System.Windows.Forms.ToolStripMenuItem).Checked = True
-                                    IXRAVELMidiInfo.MidiInfo.TrackInfo(intArea).usedChannel(intTrack).showStaff = True
+                                    IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).usedChannel(intChannel).showStaff = True
                                     channelmenu.DropDownItems.Add(chn_showstaff)
 
                                     Dim chn_damperpedal As Object
@@ -195,39 +195,39 @@ Public Class frmMain
                                     ' The pedal item is enabled only when the channel has a
                                     ' pressed-pedal event. It always starts unchecked, matching
                                     ' showDamperPedal = False.
-                                    If HaveDamperPedal(intArea, intTrack) Then
+                                    If HaveDamperPedal(intTrack, intChannel) Then
                                         CType(chn_damperpedal, System.Windows.Forms.ToolStripMenuItem).Enabled = True
                                     Else
                                         CType(chn_damperpedal, System.Windows.Forms.ToolStripMenuItem).Enabled = False
                                     End If
 
-                                    CType(chn_damperpedal, System.Windows.Forms.ToolStripMenuItem).Tag = Hex(intArea) & Hex(intTrack)
+                                    CType(chn_damperpedal, System.Windows.Forms.ToolStripMenuItem).Tag = Hex(intTrack) & Hex(intChannel)
                                     CType(chn_damperpedal, System.Windows.Forms.ToolStripMenuItem).CheckOnClick = True
                                     CType(chn_damperpedal, System.Windows.Forms.ToolStripMenuItem).Checked = False
-                                    IXRAVELMidiInfo.MidiInfo.TrackInfo(intArea).usedChannel(intTrack).showDamperPedal = False
+                                    IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).usedChannel(intChannel).showDamperPedal = False
                                     channelmenu.DropDownItems.Add(chn_damperpedal)
 
                                     ' The colour is stored per track, so a later channel of the
                                     ' same track overwrites it. The counter stops at 5, so the
                                     ' sixth and later tracks all share index 5.
-                                    IXRAVELMidiInfo.MidiInfo.TrackInfo(intArea).color = intNoteColor
+                                    IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).color = intNoteColor
                                     If intNoteColor < 5 Then intNoteColor += 1
                                     ' Key notes in this list get a 36-point dot and all others an
                                     ' 18-point dot. The control name is built from keyNote, so
                                     ' keyNote must lie in 21 to 108.
-                                    If "21,23,24,26,28,29,31,33,35,36,38,40,41,43,45,47,48,50,52,53,55,57,59,60,62,64,65,67,69,71,72,74,76,77,79,81,83,84,86,88,89,91,93,95,96,98,100,101,103,105,107,108,".IndexOf(IXRAVELMidiInfo.MidiInfo.TrackInfo(intArea).keyNote & ",") >= 0 Then
-                                        _frmMIDIPlayer.panKey.Controls.Item("Note" & IXRAVELMidiInfo.MidiInfo.TrackInfo(intArea).keyNote).Font = New Font("宋体", 36)
+                                    If "21,23,24,26,28,29,31,33,35,36,38,40,41,43,45,47,48,50,52,53,55,57,59,60,62,64,65,67,69,71,72,74,76,77,79,81,83,84,86,88,89,91,93,95,96,98,100,101,103,105,107,108,".IndexOf(IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).keyNote & ",") >= 0 Then
+                                        _frmMIDIPlayer.panKey.Controls.Item("Note" & IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).keyNote).Font = New Font("宋体", 36)
                                     Else
-                                        _frmMIDIPlayer.panKey.Controls.Item("Note" & IXRAVELMidiInfo.MidiInfo.TrackInfo(intArea).keyNote).Font = New Font("宋体", 18)
+                                        _frmMIDIPlayer.panKey.Controls.Item("Note" & IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).keyNote).Font = New Font("宋体", 18)
                                     End If
 
-                                    _frmMIDIPlayer.panKey.Controls.Item("Note" & IXRAVELMidiInfo.MidiInfo.TrackInfo(intArea).keyNote).Text = " ·"
+                                    _frmMIDIPlayer.panKey.Controls.Item("Note" & IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).keyNote).Text = " ·"
 
                                     Dim trackColor As System.Drawing.Color
 
                                     ' Index 0 to 5 always matches one Case, because the counter
                                     ' above never passes 5.
-                                    Select Case IXRAVELMidiInfo.MidiInfo.TrackInfo(intArea).color
+                                    Select Case IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).color
                                         Case 0
                                             trackColor = NoteColor.blue
                                         Case 1
@@ -242,7 +242,7 @@ Public Class frmMain
                                             trackColor = NoteColor.yellor
                                     End Select
 
-                                    _frmMIDIPlayer.panKey.Controls.Item("Note" & IXRAVELMidiInfo.MidiInfo.TrackInfo(intArea).keyNote).ForeColor = trackColor
+                                    _frmMIDIPlayer.panKey.Controls.Item("Note" & IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).keyNote).ForeColor = trackColor
                                     trackmenuitem.Image = CType(DrawMenuIcon(trackColor), System.Drawing.Image)
 
                                 End If
@@ -250,7 +250,7 @@ Public Class frmMain
 
                             ' Channel 10 is labelled as percussion instead of listing instrument
                             ' names.
-                            If intTrack + 1 = 10 Then
+                            If intChannel + 1 = 10 Then
                                 channelmenu.Text = channelmenu.Text & "(打击乐器)"
                             Else
                                 channelmenu.Text = channelmenu.Text & "(" & strInstrument.Trim & ")"
