@@ -105,8 +105,8 @@ Public Class frmMain
         Dim strInstrument As String
         strInstrument = ""
 
-        Dim bolYES As Boolean
-        bolYES = False
+        Dim bolChannelItemsAdded As Boolean
+        bolChannelItemsAdded = False
 
         Dim intNoteColor As Integer
 
@@ -141,7 +141,7 @@ Public Class frmMain
 
                         If IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).usedChannel(intChannel).used Then
                             strInstrument = ""
-                            bolYES = False
+                            bolChannelItemsAdded = False
 
                             Dim channelmenu As New System.Windows.Forms.ToolStripMenuItem("通道" & CStr(intChannel + 1), Nothing)
                             trackmenuitem.DropDownItems.Add(channelmenu)
@@ -149,19 +149,19 @@ Public Class frmMain
                             ' usedInstrument ends in a comma, so the last split element is empty
                             ' and the loop stops at Length - 2. For example, "0,24," gives "0",
                             ' "24", "" and the loop reads indexes 0 and 1.
-                            Dim sendTools As String() = IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).usedChannel(intChannel).usedInstrument.Split(CChar(","))
-                            For i As Integer = 0 To sendTools.Length - 2
+                            Dim arrstrInstrumentID As String() = IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).usedChannel(intChannel).usedInstrument.Split(CChar(","))
+                            For i As Integer = 0 To arrstrInstrumentID.Length - 2
 
                                 ' The string index is converted to Integer implicitly. Text that
                                 ' is not a number throws.
-                                strInstrument += InstrumentToVoice(sendTools(i)) & " "
+                                strInstrument += InstrumentToVoice(arrstrInstrumentID(i)) & " "
                                 ' Only instruments 0 to 7 outside channel 10, the General MIDI
-                                ' percussion channel, get the show/play/staff/pedal items. bolYES
+                                ' percussion channel, get the show/play/staff/pedal items. bolChannelItemsAdded
                                 ' ensures one set per channel even when several such instruments
                                 ' appear.
-                                If "0,1,2,3,4,5,6,7,".IndexOf(sendTools(i) & ",") >= 0 And intChannel + 1 <> 10 And bolYES = False Then
+                                If "0,1,2,3,4,5,6,7,".IndexOf(arrstrInstrumentID(i) & ",") >= 0 And intChannel + 1 <> 10 And bolChannelItemsAdded = False Then
 
-                                    bolYES = True
+                                    bolChannelItemsAdded = True
 
                                     Dim chn_shownote As Object = New System.Windows.Forms.ToolStripMenuItem("显示音符", Nothing, AddressOf ShowChannelNote)
                                     ' The handlers read the first character as the track and the
