@@ -163,47 +163,47 @@ Public Class frmMain
 
                                     bolChannelItemsAdded = True
 
-                                    Dim chn_shownote As Object = New System.Windows.Forms.ToolStripMenuItem("显示音符", Nothing, AddressOf ShowChannelNote)
+                                    Dim chn_shownote As New System.Windows.Forms.ToolStripMenuItem("显示音符", Nothing, AddressOf ShowChannelNote)
                                     ' The handlers read the first character as the track and the
                                     ' second as the channel, one hex digit each. This encoding
                                     ' holds only while both indexes stay below 16.
-                                    CType(chn_shownote, System.Windows.Forms.ToolStripMenuItem).Tag = Hex(intTrack) & Hex(intChannel)
-                                    CType(chn_shownote, System.Windows.Forms.ToolStripMenuItem).CheckOnClick = True
-                                    CType(chn_shownote, System.Windows.Forms.ToolStripMenuItem).Checked = True
+                                    chn_shownote.Tag = Hex(intTrack) & Hex(intChannel)
+                                    chn_shownote.CheckOnClick = True
+                                    chn_shownote.Checked = True
                                     IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).usedChannel(intChannel).showNote = True
                                     channelmenu.DropDownItems.Add(chn_shownote)
 
-                                    Dim chn_playnote As Object
+                                    Dim chn_playnote As System.Windows.Forms.ToolStripMenuItem
                                     chn_playnote = New System.Windows.Forms.ToolStripMenuItem("演奏音符", Nothing, AddressOf PlayChannelNote)
-                                    CType(chn_playnote, System.Windows.Forms.ToolStripMenuItem).Tag = Hex(intTrack) & Hex(intChannel)
-                                    CType(chn_playnote, System.Windows.Forms.ToolStripMenuItem).CheckOnClick = True
-                                    CType(chn_playnote, System.Windows.Forms.ToolStripMenuItem).Checked = True
+                                    chn_playnote.Tag = Hex(intTrack) & Hex(intChannel)
+                                    chn_playnote.CheckOnClick = True
+                                    chn_playnote.Checked = True
                                     channelmenu.DropDownItems.Add(chn_playnote)
 
 
-                                    Dim chn_showstaff As Object
+                                    Dim chn_showstaff As System.Windows.Forms.ToolStripMenuItem
                                     chn_showstaff = New System.Windows.Forms.ToolStripMenuItem("显示五线谱", Nothing, AddressOf ShowChannelStaff)
-                                    CType(chn_showstaff, System.Windows.Forms.ToolStripMenuItem).Tag = Hex(intTrack) & Hex(intChannel)
-                                    CType(chn_showstaff, System.Windows.Forms.ToolStripMenuItem).CheckOnClick = True
-                                    CType(chn_showstaff, System.Windows.Forms.ToolStripMenuItem).Checked = True
+                                    chn_showstaff.Tag = Hex(intTrack) & Hex(intChannel)
+                                    chn_showstaff.CheckOnClick = True
+                                    chn_showstaff.Checked = True
                                     IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).usedChannel(intChannel).showStaff = True
                                     channelmenu.DropDownItems.Add(chn_showstaff)
 
-                                    Dim chn_damperpedal As Object
+                                    Dim chn_damperpedal As System.Windows.Forms.ToolStripMenuItem
                                     chn_damperpedal = New System.Windows.Forms.ToolStripMenuItem("显示延音踏板", Nothing, AddressOf ShowChannelDamperPedal)
 
                                     ' The pedal item is enabled only when the channel has a
                                     ' pressed-pedal event. It always starts unchecked, matching
                                     ' showDamperPedal = False.
                                     If HaveDamperPedal(intTrack, intChannel) Then
-                                        CType(chn_damperpedal, System.Windows.Forms.ToolStripMenuItem).Enabled = True
+                                        chn_damperpedal.Enabled = True
                                     Else
-                                        CType(chn_damperpedal, System.Windows.Forms.ToolStripMenuItem).Enabled = False
+                                        chn_damperpedal.Enabled = False
                                     End If
 
-                                    CType(chn_damperpedal, System.Windows.Forms.ToolStripMenuItem).Tag = Hex(intTrack) & Hex(intChannel)
-                                    CType(chn_damperpedal, System.Windows.Forms.ToolStripMenuItem).CheckOnClick = True
-                                    CType(chn_damperpedal, System.Windows.Forms.ToolStripMenuItem).Checked = False
+                                    chn_damperpedal.Tag = Hex(intTrack) & Hex(intChannel)
+                                    chn_damperpedal.CheckOnClick = True
+                                    chn_damperpedal.Checked = False
                                     IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).usedChannel(intChannel).showDamperPedal = False
                                     channelmenu.DropDownItems.Add(chn_damperpedal)
 
@@ -243,7 +243,7 @@ Public Class frmMain
                                     End Select
 
                                     _frmMIDIPlayer.panKey.Controls.Item("Note" & IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).keyNote).ForeColor = trackColor
-                                    trackmenuitem.Image = CType(DrawMenuIcon(trackColor), System.Drawing.Image)
+                                    trackmenuitem.Image = DrawMenuIcon(trackColor)
 
                                 End If
                             Next
@@ -786,7 +786,7 @@ EndLoop:
         NetSpeedStatus.BorderStyle = Border3DStyle.Etched
 
         ' Drawn with 1000, the same value ShowNetSpeed uses when no server connection is found.
-        NetSpeedStatus.Image = DrawNetSpeedImage(CInt(1000))
+        NetSpeedStatus.Image = DrawNetSpeedImage(1000)
 
         Me.tspBottom.Items.Add(NetSpeedStatus)
 
