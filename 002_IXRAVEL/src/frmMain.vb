@@ -1252,12 +1252,12 @@ EndLoop:
 
     Private Sub ChangeCurrentPostion(ByVal sender As Object, ByVal e As System.EventArgs)
 
-        Dim PreCurrentPostion As System.Windows.Forms.ToolStripMenuItem
-        PreCurrentPostion = CType(sender, System.Windows.Forms.ToolStripMenuItem)
+        Dim currentpositionmenu As System.Windows.Forms.ToolStripMenuItem
+        currentpositionmenu = CType(sender, System.Windows.Forms.ToolStripMenuItem)
 
         Dim intBarLineID As Integer = IXRAVELMidiInfo.PlayingBarID
 
-        Select Case PreCurrentPostion.Name
+        Select Case currentpositionmenu.Name
 
             Case "PreBarLine"
 
