@@ -204,7 +204,7 @@ Public Class frmRoomAttribute
         IXRAVELNet.SendToServer(ModuleID.MemberShip, clsNet.NetSubCode.LockRoom, bytData, False)
 
         '立即向服务器请求房间信息，更新缓冲区
-        IXRAVELNet.RequestRoomInfo(CStr(Me.GetRoomIDString(Me.intRoomID)))
+        IXRAVELNet.RequestRoomInfo(Me.GetRoomIDString(Me.intRoomID))
 
     End Sub
 
@@ -291,7 +291,7 @@ Public Class frmRoomAttribute
 
         IXRAVELNet.SendToServer(ModuleID.MemberShip, clsNet.NetSubCode.RoomAttribute, bytData, False)
 
-        IXRAVELNet.RequestRoomInfo(CStr(Me.GetRoomIDString(Me.intRoomID)))
+        IXRAVELNet.RequestRoomInfo(Me.GetRoomIDString(Me.intRoomID))
 
     End Sub
 
@@ -337,7 +337,7 @@ Public Class frmRoomAttribute
 
             IXRAVELNet.SendToServer(ModuleID.MemberShip, clsNet.NetSubCode.AddMasterAgent, bytData, False)
 
-            IXRAVELNet.RequestRoomInfo(CStr(Me.GetRoomIDString(Me.intRoomID)))
+            IXRAVELNet.RequestRoomInfo(Me.GetRoomIDString(Me.intRoomID))
 
             ' As after removing a deputy, the list is rebuilt once the refreshed room info is in.
             Threading.Thread.Sleep(2000)
@@ -391,7 +391,7 @@ Public Class frmRoomAttribute
 
         IXRAVELNet.SendToServer(ModuleID.MemberShip, clsNet.NetSubCode.DeleteMasterAgent, bytData, False)
 
-        IXRAVELNet.RequestRoomInfo(CStr(Me.GetRoomIDString(Me.intRoomID)))
+        IXRAVELNet.RequestRoomInfo(Me.GetRoomIDString(Me.intRoomID))
 
         ' The window does not respond for these two seconds. The list is then rebuilt from
         ' whatever RoomInfo holds at that point.
