@@ -752,13 +752,13 @@ Public Class frmMusicWorld
             Me.Top = 0
             Me.Left = 0
 
-            _frmMain.ms.Items.Item("FileMenu").Tag = CBool(_frmMain.ms.Items.Item("FileMenu").Enabled)
+            _frmMain.ms.Items.Item("FileMenu").Tag = _frmMain.ms.Items.Item("FileMenu").Enabled
             _frmMain.ms.Items.Item("FileMenu").Enabled = False
 
-            _frmMain.ms.Items.Item("TrackMenu").Tag = CBool(_frmMain.ms.Items.Item("TrackMenu").Enabled)
+            _frmMain.ms.Items.Item("TrackMenu").Tag = _frmMain.ms.Items.Item("TrackMenu").Enabled
             _frmMain.ms.Items.Item("TrackMenu").Enabled = False
 
-            _frmMain.ms.Items.Item("ControlMenu").Tag = CBool(_frmMain.ms.Items.Item("ControlMenu").Enabled)
+            _frmMain.ms.Items.Item("ControlMenu").Tag = _frmMain.ms.Items.Item("ControlMenu").Enabled
             _frmMain.ms.Items.Item("ControlMenu").Enabled = False
         Else
             _frmMain.ms.Items.Item("FileMenu").Enabled = CBool(_frmMain.ms.Items.Item("FileMenu").Tag)
@@ -1234,7 +1234,6 @@ Public Class frmMusicWorld
         Dim intFromMemberIDLength As Byte
         Dim intToMemberIDLength As Byte
 
-        Dim intAryLength As Integer
         Dim intIdxPosition As Integer
 
         Dim shortRoomID As UShort
@@ -1242,8 +1241,7 @@ Public Class frmMusicWorld
         HBytes = System.BitConverter.GetBytes(shortRoomID)
         ReDim TBytes(HBytes.Length - 1)
         HBytes.CopyTo(TBytes, 0)
-        intAryLength = HBytes.Length
-        intIdxPosition = intAryLength
+        intIdxPosition = HBytes.Length
 
         HBytes = Encrypt(System.Text.Encoding.Unicode.GetBytes(MemberInfo.MemberID.Trim.ToCharArray), IXRAVELNet.MusicWorld.CurrentUserInfo.SessionKey)
         ' The length prefix is a single byte. An encrypted ID longer than 255 bytes overflows the
@@ -1287,7 +1285,6 @@ Public Class frmMusicWorld
         Dim intFromMemberIDLength As Byte
         Dim intToMemberIDLength As Byte
 
-        Dim intAryLength As Integer
         Dim intIdxPosition As Integer
 
         Dim shortRoomID As UShort
@@ -1295,8 +1292,7 @@ Public Class frmMusicWorld
         HBytes = System.BitConverter.GetBytes(shortRoomID)
         ReDim TBytes(HBytes.Length - 1)
         HBytes.CopyTo(TBytes, 0)
-        intAryLength = HBytes.Length
-        intIdxPosition = intAryLength
+        intIdxPosition = HBytes.Length
 
         HBytes = Encrypt(System.Text.Encoding.Unicode.GetBytes(MemberInfo.MemberID.Trim.ToCharArray), IXRAVELNet.MusicWorld.CurrentUserInfo.SessionKey)
         intFromMemberIDLength = HBytes.Length
@@ -1333,7 +1329,6 @@ Public Class frmMusicWorld
         Dim intFromMemberIDLength As Byte
         Dim intToMemberIDLength As Byte
 
-        Dim intAryLength As Integer
         Dim intIdxPosition As Integer
 
         Dim shortRoomID As UShort
@@ -1341,8 +1336,7 @@ Public Class frmMusicWorld
         HBytes = System.BitConverter.GetBytes(shortRoomID)
         ReDim TBytes(HBytes.Length - 1)
         HBytes.CopyTo(TBytes, 0)
-        intAryLength = HBytes.Length
-        intIdxPosition = intAryLength
+        intIdxPosition = HBytes.Length
 
         HBytes = Encrypt(System.Text.Encoding.Unicode.GetBytes(MemberInfo.MemberID.Trim.ToCharArray), IXRAVELNet.MusicWorld.CurrentUserInfo.SessionKey)
         intFromMemberIDLength = HBytes.Length
@@ -1380,7 +1374,6 @@ Public Class frmMusicWorld
         Dim intFromMemberIDLength As Byte
         Dim intToMemberIDLength As Byte
 
-        Dim intAryLength As Integer
         Dim intIdxPosition As Integer
 
         Dim shortRoomID As UShort
@@ -1388,8 +1381,7 @@ Public Class frmMusicWorld
         HBytes = System.BitConverter.GetBytes(shortRoomID)
         ReDim TBytes(HBytes.Length - 1)
         HBytes.CopyTo(TBytes, 0)
-        intAryLength = HBytes.Length
-        intIdxPosition = intAryLength
+        intIdxPosition = HBytes.Length
 
         HBytes = Encrypt(System.Text.Encoding.Unicode.GetBytes(MemberInfo.MemberID.Trim.ToCharArray), IXRAVELNet.MusicWorld.CurrentUserInfo.SessionKey)
         intFromMemberIDLength = HBytes.Length
