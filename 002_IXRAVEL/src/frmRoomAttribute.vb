@@ -143,7 +143,7 @@ Public Class frmRoomAttribute
         Dim intIndex As Integer
 
         Dim strLockCode As String = ""
-        Dim objLockCode As Object
+        Dim strOldLockCode As String
 
         '必须是房间主人或房间主人代理才能设置锁房密码
         intIndex = GetRoomArrayID(Me.intRoomID)
@@ -151,7 +151,7 @@ Public Class frmRoomAttribute
 
             ' This is the cached code from the last room info, captured before the typed one. It
             ' is sent second, after the new code.
-            objLockCode = .LockCode
+            strOldLockCode = .LockCode
 
             ' Repeats the owner-or-deputy check from WriteRoomAttribute at send time.
             If IXRAVELNet.MusicWorld.CurrentUserInfo.MemberID = .MasterID Or IsMasterAgent(Me.intRoomID, IXRAVELNet.MusicWorld.CurrentUserInfo.MemberID) Then
@@ -189,7 +189,7 @@ Public Class frmRoomAttribute
         intPosition += bytTempData.Length
 
         '确保锁房密码一致
-        bytTempData = Encrypt(Encoding.Unicode.GetBytes(objLockCode.ToCharArray), IXRAVELNet.MusicWorld.CurrentUserInfo.SessionKey)
+        bytTempData = Encrypt(Encoding.Unicode.GetBytes(strOldLockCode.ToCharArray), IXRAVELNet.MusicWorld.CurrentUserInfo.SessionKey)
         bytDataLength = bytTempData.Length
         ' Upper bound becomes old length plus n, so the buffer grows by n + 1: one length byte and
         ' the n encrypted bytes of the cached code.
