@@ -669,7 +669,7 @@ Public Class frmMusicWorld
                         dt.Rows(dt.Rows.Count - 1).Item("RoomMaster") = .MasterNickName & "(" & .MasterID & ")"
                     End If
                     dt.Rows(dt.Rows.Count - 1).Item("OnlineNum") = .OnlineNum & "/" & .MaxNum
-                    dt.Rows(dt.Rows.Count - 1).Item("LevelRange") = CInt(.MinLevel) & "-" & CInt(.MaxLevel)
+                    dt.Rows(dt.Rows.Count - 1).Item("LevelRange") = .MinLevel & "-" & .MaxLevel
 
                     dt.Rows(dt.Rows.Count - 1).Item("Rank") = IIf(.Rank > 0, .Rank, "-")
 
