@@ -397,7 +397,7 @@ Public Class frmMain
 
             ' Assumes each staff has at least one symbol. The last symbol's start time sets the
             ' progress range.
-            frmProgressBar.myProgress.Maximum = CInt(staff.symbols.Item(staff.symbols.Count - 1).StartTime)
+            frmProgressBar.myProgress.Maximum = staff.symbols.Item(staff.symbols.Count - 1).StartTime
 
             frmProgressBar.lblCaption.Text = "正在创建音轨 " & CStr(staff.tracknum) & " 的五线谱"
             gap = 0
@@ -410,7 +410,7 @@ Public Class frmMain
                 ' Redraws only after progress has advanced by 1/50 of the range, about 50
                 ' refreshes per staff. With a range of 48000 that is every 960.
                 If sym.StartTime - frmProgressBar.myProgress.Value >= frmProgressBar.myProgress.Maximum / 50 Then
-                    frmProgressBar.myProgress.Value = CInt(sym.StartTime)
+                    frmProgressBar.myProgress.Value = sym.StartTime
                     frmProgressBar.Refresh()
                 End If
 
@@ -1362,7 +1362,7 @@ EndLoop:
         currentfile(1) = strFileName
 
         For i = 1 To 5
-            SaveSetting("IXRAVEL", "CurrentFile", CStr(i), CStr(currentfile(i)))
+            SaveSetting("IXRAVEL", "CurrentFile", CStr(i), currentfile(i))
         Next
     End Sub
 
