@@ -1,4 +1,0 @@
-Partial Class frmMIDIPlayer
-    Inherits System.Windows.Forms.Form
-
-End Class
