@@ -1,5 +1,5 @@
 ' Stand-in for Microsoft.DirectX.Direct3D (a renderer that can't be had here), written from the callers
-' in 002_IXRAVEL/src (frmMIDIPlayer.6/.7/.8.vb, frmMain.vb, frmSheetMusicTest.vb, modMain.vb).
+' in 002_IXRAVEL/src (frmMIDIPlayer.Layout/.Textures/.Render.vb, frmMain.vb, frmSheetMusicTest.vb, modMain.vb).
 ' A Device draws with GDI+ into an off-screen bitmap the size of its target window; Present hands
 ' the finished frame to that window's UI thread, which paints it. Only what the callers use is here.
 
