@@ -1,5 +1,5 @@
 Imports System.Threading
-Imports WaveLibMixer
+Imports WaveLib.AudioMixer
 
 Partial Public Class frmMIDIPlayer
     Inherits System.Windows.Forms.Form

@@ -1,4 +1,4 @@
-Imports WaveLibMixer
+Imports WaveLib.AudioMixer
 Imports System.IO
 Imports Microsoft.DirectX
 Imports Microsoft.DirectX.Direct3D
