@@ -12,12 +12,12 @@ Partial Public Class frmMIDIPlayer
         If MidiPlayer.PlayStatus = MidiPlayStatus.Stopped Or MidiPlayer.PlayStatus = MidiPlayStatus.Paused Then
             Dim intMouseX As Integer = pbxMain.PointToClient(MousePosition).X '鼠标的坐标
             Dim intMouseY As Integer = pbxMain.PointToClient(MousePosition).Y
-            For ayrint0 As Integer = 0 To arraySprite.Length - 1
-                If arraySprite(ayrint0).show Then
+            For i As Integer = 0 To arraySprite.Length - 1
+                If arraySprite(i).show Then
                     ' Hit test. position.Y is the sprite's bottom edge, since the sprite spans
                     ' from Y - height up to Y. Every visible sprite containing the point is
                     ' collected, so overlapping notes each get their own caption in the menu.
-                    If arraySprite(ayrint0).position.X <= intMouseX And arraySprite(ayrint0).position.X + arraySprite(ayrint0).width >= intMouseX And arraySprite(ayrint0).position.Y >= intMouseY And arraySprite(ayrint0).position.Y - arraySprite(ayrint0).height <= intMouseY Then
+                    If arraySprite(i).position.X <= intMouseX And arraySprite(i).position.X + arraySprite(i).width >= intMouseX And arraySprite(i).position.Y >= intMouseY And arraySprite(i).position.Y - arraySprite(i).height <= intMouseY Then
                         If Not bolFingerSprite Then
                             ' The first hit of this opening discards entries from any earlier
                             ' opening, so Tag indices always refer to the current list.
@@ -27,9 +27,9 @@ Partial Public Class frmMIDIPlayer
                             ' Grows the array by one. The new upper bound equals the old length.
                             ReDim Preserve FingerSprite(FingerSprite.Length)
                         End If
-                        FingerSprite(FingerSprite.Length - 1).trackID = arraySprite(ayrint0).trackID
-                        FingerSprite(FingerSprite.Length - 1).eventID = arraySprite(ayrint0).eventID
-                        FingerSprite(FingerSprite.Length - 1).fingers = arraySprite(ayrint0).fingers
+                        FingerSprite(FingerSprite.Length - 1).trackID = arraySprite(i).trackID
+                        FingerSprite(FingerSprite.Length - 1).eventID = arraySprite(i).eventID
+                        FingerSprite(FingerSprite.Length - 1).fingers = arraySprite(i).fingers
                     End If
                 End If
             Next
@@ -37,13 +37,13 @@ Partial Public Class frmMIDIPlayer
                 'OK，这里要建立相应的菜单了
                 FingersMenu.Items.Clear()
                 FingersMenu.Visible = True
-                For ayrint0 As Integer = 0 To FingerSprite.Length - 1
-                    Dim tsmiFingersCaption As New ToolStripMenuItem("音轨:" & FingerSprite(ayrint0).trackID & " 事件:" & FingerSprite(ayrint0).eventID)
+                For i As Integer = 0 To FingerSprite.Length - 1
+                    Dim tsmiFingersCaption As New ToolStripMenuItem("音轨:" & FingerSprite(i).trackID & " 事件:" & FingerSprite(i).eventID)
                     Dim TrackColor As Color
                     With IXRAVELMidiInfo.MidiInfo
                         ' Track colour indices 0 to 5 are mapped. Any other value leaves
                         ' TrackColor at its default Color.
-                        Select Case .TrackInfo(FingerSprite(ayrint0).trackID).color
+                        Select Case .TrackInfo(FingerSprite(i).trackID).color
                             Case 0
                                 TrackColor = NoteColor.blue
                             Case 1
@@ -64,7 +64,7 @@ Partial Public Class frmMIDIPlayer
                     tsmiFingersCaption.DropDownItems.Add(tsmiMarkFingers)
                     Dim tsmiClearFingers As New ToolStripMenuItem("清除指法")
                     ' Index into FingerSprite. MarkFingers reads it back through CInt(Tag).
-                    tsmiClearFingers.Tag = ayrint0
+                    tsmiClearFingers.Tag = i
                     ' The clear item carries the right-hand "0" name. MarkFingers treats FingerR0
                     ' and FingerL0 the same, setting Fingers to "0".
                     tsmiClearFingers.Name = "FingerR0"
@@ -81,96 +81,96 @@ Partial Public Class frmMIDIPlayer
                     tsmiMarkFingers.DropDownItems.Add(tsmiRStyle)
                     tsmiMarkFingers.DropDownItems.Add(tsmiLStyle)
                     Dim tsmiRFinger1 As New ToolStripMenuItem("1大拇指")
-                    tsmiRFinger1.Tag = ayrint0
+                    tsmiRFinger1.Tag = i
                     tsmiRFinger1.Name = "FingerR1"
                     AddHandler tsmiRFinger1.Click, AddressOf MarkFingers
                     tsmiRStyle.DropDownItems.Add(tsmiRFinger1)
                     Dim tsmiRFinger2 As New ToolStripMenuItem("2食指")
-                    tsmiRFinger2.Tag = ayrint0
+                    tsmiRFinger2.Tag = i
                     tsmiRFinger2.Name = "FingerR2"
                     AddHandler tsmiRFinger2.Click, AddressOf MarkFingers
                     tsmiRStyle.DropDownItems.Add(tsmiRFinger2)
                     Dim tsmiRFinger3 As New ToolStripMenuItem("3中指")
-                    tsmiRFinger3.Tag = ayrint0
+                    tsmiRFinger3.Tag = i
                     tsmiRFinger3.Name = "FingerR3"
                     AddHandler tsmiRFinger3.Click, AddressOf MarkFingers
                     tsmiRStyle.DropDownItems.Add(tsmiRFinger3)
                     Dim tsmiRFinger4 As New ToolStripMenuItem("4无名指")
-                    tsmiRFinger4.Tag = ayrint0
+                    tsmiRFinger4.Tag = i
                     tsmiRFinger4.Name = "FingerR4"
                     AddHandler tsmiRFinger4.Click, AddressOf MarkFingers
                     tsmiRStyle.DropDownItems.Add(tsmiRFinger4)
                     Dim tsmiRFinger5 As New ToolStripMenuItem("5小指")
-                    tsmiRFinger5.Tag = ayrint0
+                    tsmiRFinger5.Tag = i
                     tsmiRFinger5.Name = "FingerR5"
                     AddHandler tsmiRFinger5.Click, AddressOf MarkFingers
                     tsmiRStyle.DropDownItems.Add(tsmiRFinger5)
                     ' Right-hand fingers are stored as "1" to "5" and left-hand ones as circled
                     ' digits. These strings must match those set in MarkFingers and those switched
                     ' on in GetFingersArray.
-                    If FingerSprite(ayrint0).fingers = "1" Then
+                    If FingerSprite(i).fingers = "1" Then
                         tsmiRStyle.Checked = True
                         tsmiRFinger1.Checked = True
                     End If
-                    If FingerSprite(ayrint0).fingers = "2" Then
+                    If FingerSprite(i).fingers = "2" Then
                         tsmiRStyle.Checked = True
                         tsmiRFinger2.Checked = True
                     End If
-                    If FingerSprite(ayrint0).fingers = "3" Then
+                    If FingerSprite(i).fingers = "3" Then
                         tsmiRStyle.Checked = True
                         tsmiRFinger3.Checked = True
                     End If
-                    If FingerSprite(ayrint0).fingers = "4" Then
+                    If FingerSprite(i).fingers = "4" Then
                         tsmiRStyle.Checked = True
                         tsmiRFinger4.Checked = True
                     End If
-                    If FingerSprite(ayrint0).fingers = "5" Then
+                    If FingerSprite(i).fingers = "5" Then
                         tsmiRStyle.Checked = True
                         tsmiRFinger5.Checked = True
                     End If
 
                     Dim tsmiLFinger1 As New ToolStripMenuItem("①大拇指")
-                    tsmiLFinger1.Tag = ayrint0
+                    tsmiLFinger1.Tag = i
                     tsmiLFinger1.Name = "FingerL1"
                     AddHandler tsmiLFinger1.Click, AddressOf MarkFingers
                     tsmiLStyle.DropDownItems.Add(tsmiLFinger1)
                     Dim tsmiLFinger2 As New ToolStripMenuItem("②食指")
-                    tsmiLFinger2.Tag = ayrint0
+                    tsmiLFinger2.Tag = i
                     tsmiLFinger2.Name = "FingerL2"
                     AddHandler tsmiLFinger2.Click, AddressOf MarkFingers
                     tsmiLStyle.DropDownItems.Add(tsmiLFinger2)
                     Dim tsmiLFinger3 As New ToolStripMenuItem("③中指")
-                    tsmiLFinger3.Tag = ayrint0
+                    tsmiLFinger3.Tag = i
                     tsmiLFinger3.Name = "FingerL3"
                     AddHandler tsmiLFinger3.Click, AddressOf MarkFingers
                     tsmiLStyle.DropDownItems.Add(tsmiLFinger3)
                     Dim tsmiLFinger4 As New ToolStripMenuItem("④无名指")
-                    tsmiLFinger4.Tag = ayrint0
+                    tsmiLFinger4.Tag = i
                     tsmiLFinger4.Name = "FingerL4"
                     AddHandler tsmiLFinger4.Click, AddressOf MarkFingers
                     tsmiLStyle.DropDownItems.Add(tsmiLFinger4)
                     Dim tsmiLFinger5 As New ToolStripMenuItem("⑤小指")
-                    tsmiLFinger5.Tag = ayrint0
+                    tsmiLFinger5.Tag = i
                     tsmiLFinger5.Name = "FingerL5"
                     AddHandler tsmiLFinger5.Click, AddressOf MarkFingers
                     tsmiLStyle.DropDownItems.Add(tsmiLFinger5)
-                    If FingerSprite(ayrint0).fingers = "①" Then
+                    If FingerSprite(i).fingers = "①" Then
                         tsmiLStyle.Checked = True
                         tsmiLFinger1.Checked = True
                     End If
-                    If FingerSprite(ayrint0).fingers = "②" Then
+                    If FingerSprite(i).fingers = "②" Then
                         tsmiLStyle.Checked = True
                         tsmiLFinger2.Checked = True
                     End If
-                    If FingerSprite(ayrint0).fingers = "③" Then
+                    If FingerSprite(i).fingers = "③" Then
                         tsmiLStyle.Checked = True
                         tsmiLFinger3.Checked = True
                     End If
-                    If FingerSprite(ayrint0).fingers = "④" Then
+                    If FingerSprite(i).fingers = "④" Then
                         tsmiLStyle.Checked = True
                         tsmiLFinger4.Checked = True
                     End If
-                    If FingerSprite(ayrint0).fingers = "⑤" Then
+                    If FingerSprite(i).fingers = "⑤" Then
                         tsmiLStyle.Checked = True
                         tsmiLFinger5.Checked = True
                     End If
