@@ -405,17 +405,17 @@ Public Class clsMIDIPlayer
             Dim bytOldStatus As Byte = PlayerStatus.PlayStatus
             PlayerStatus.PlayStatus = value
             Select Case value
-                Case 0  '停止
+                Case MidiPlayStatus.Stopped  '停止
                     ' This writes the field directly, so unlike the TickNum setter it does not
                     ' move showEventID or playEventID.
                     PlayerStatus.TickNum = 0
                     timeKillEvent(MIDITimerID)
                     m_NextNote = GetNextNote()
-                Case 1  '再生
+                Case MidiPlayStatus.Playing  '再生
                     ' MIDITimerID keeps only the newest timer, so a new timer must only be started
                     ' from the stopped or paused state. PlayMIDIOperation keeps to this.
                     MIDITimerID = timeSetEvent(1, 0, timer, Nothing, elapse_Periodically Or timer_UseCallbackFuntion)
-                Case 2  '一時停止
+                Case MidiPlayStatus.Paused  '一時停止
                     timeKillEvent(MIDITimerID)
                     ClearKeyboard()
                     m_NextNote = GetNextNote()
@@ -466,7 +466,7 @@ Public Class clsMIDIPlayer
     Sub PlayMIDIOperation()
         If IXRAVELMidiInfo.MidiInfo.TrackInfo IsNot Nothing Then
             Select Case MidiPlayer.PlayStatus
-                Case 0
+                Case MidiPlayStatus.Stopped
                     ' The three count-in clicks block the calling thread for about 2.7 s before
                     ' play starts.
                     For i = 1 To 3
@@ -480,11 +480,11 @@ Public Class clsMIDIPlayer
                     Else
                         MidiPlayer.UploadScore = True
                     End If
-                    MidiPlayer.PlayStatus = 1
-                Case 2
-                    MidiPlayer.PlayStatus = 1
-                Case 1
-                    MidiPlayer.PlayStatus = 2
+                    MidiPlayer.PlayStatus = MidiPlayStatus.Playing
+                Case MidiPlayStatus.Paused
+                    MidiPlayer.PlayStatus = MidiPlayStatus.Playing
+                Case MidiPlayStatus.Playing
+                    MidiPlayer.PlayStatus = MidiPlayStatus.Paused
             End Select
         End If
     End Sub

@@ -177,9 +177,9 @@ Partial Public Class frmMIDIPlayer
             tsTop.Items("SetPositionA").Enabled = True
 
             Select Case MidiPlayer.PlayStatus
-                Case 1
+                Case MidiPlayStatus.Playing
                     tsTop.Items("StartPlayMIDI").Text = "暂停"
-                Case 2
+                Case MidiPlayStatus.Paused
                     tsTop.Items("StartPlayMIDI").Text = "继续"
             End Select
 

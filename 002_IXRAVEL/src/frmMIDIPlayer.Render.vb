@@ -232,18 +232,18 @@ Partial Public Class frmMIDIPlayer
 
                         If MidiPlayer.TrainMode Then
                             Select Case MidiPlayer.PlayStatus
-                                Case 0, 4
-                                Case 1
+                                Case MidiPlayStatus.Stopped, 4
+                                Case MidiPlayStatus.Playing
                                     ' Status 1 switches to holding (2) when such a note is within
                                     ' 5 px either side of the line. Status 2 then keeps holding
                                     ' while one lies 0 to 10 px above it.
                                     If Math.Abs(arraySprite(i).position.Y - pbxMain.Height) <= 5 Then
                                         If arraySprite(i).hitType <= 1 Then
-                                            MidiPlayer.PlayStatus = 2
+                                            MidiPlayer.PlayStatus = MidiPlayStatus.Paused
                                             playPosition = False
                                         End If
                                     End If
-                                Case 2
+                                Case MidiPlayStatus.Paused
                                     If pbxMain.Height - arraySprite(i).position.Y <= 10 And pbxMain.Height - arraySprite(i).position.Y >= 0 Then
                                         If arraySprite(i).show Then
                                             If arraySprite(i).hitType <= 1 Then
@@ -335,8 +335,8 @@ Partial Public Class frmMIDIPlayer
             Next
             If MidiPlayer.TrainMode Then
                 If playPosition Then
-                    If MidiPlayer.PlayStatus = 2 Then
-                        MidiPlayer.PlayStatus = 1
+                    If MidiPlayer.PlayStatus = MidiPlayStatus.Paused Then
+                        MidiPlayer.PlayStatus = MidiPlayStatus.Playing
                     End If
                 End If
             End If
