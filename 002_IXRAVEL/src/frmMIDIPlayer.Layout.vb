@@ -54,11 +54,11 @@ Partial Public Class frmMIDIPlayer
         For i = 22 To 108
             CType(panKey.Controls("Note" & i), CheckBox).Checked = False
             panKey.Controls("Note" & i).Top = -1
-            If "21,23,24,26,28,29,31,33,35,36,38,40,41,43,45,47,48,50,52,53,55,57,59,60,62,64,65,67,69,71,72,74,76,77,79,81,83,84,86,88,89,91,93,95,96,98,100,101,103,105,107,108,".IndexOf(i & ",") >= 0 Then
+            If StrWhite.IndexOf(i & ",") >= 0 Then
                 ' Neighbouring white keys follow straight on. Otherwise the step skips the black
                 ' key between. Each key must already be placed before the next, so the ascending
                 ' loop order matters.
-                If "21,23,24,26,28,29,31,33,35,36,38,40,41,43,45,47,48,50,52,53,55,57,59,60,62,64,65,67,69,71,72,74,76,77,79,81,83,84,86,88,89,91,93,95,96,98,100,101,103,105,107,108,".IndexOf(i - 1 & ",") >= 0 Then
+                If StrWhite.IndexOf(i - 1 & ",") >= 0 Then
                     panKey.Controls("Note" & i).Left = panKey.Controls("Note" & i - 1).Left + WhiteCount - 1
                 Else
                     panKey.Controls("Note" & i).Left = panKey.Controls("Note" & i - 2).Left + WhiteCount - 1

@@ -133,8 +133,8 @@ Partial Public Class frmMIDIPlayer
                 ' channel. Drums never get a falling mark.
                 If IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrackID).EventInfo(intEventID).ChannelID + 1 <> 10 Then
                     ' Only IDs 0 to 7 match. A two-digit ID such as 17 gives "17," and fails,
-                    ' because the list never has two adjacent digits.
-                    If "0,1,2,3,4,5,6,7,".IndexOf(IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrackID).EventInfo(intEventID).InstrumentID & ",") >= 0 Then
+                    ' because strShowInstrument never has two adjacent digits.
+                    If strShowInstrument.IndexOf(IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrackID).EventInfo(intEventID).InstrumentID & ",") >= 0 Then
                         ' 21 to 108 is the 88-key piano range, so Note - 21 below indexes
                         ' arrayNoteKeyInfo from 0 to 87. Velocity 0 is left out because a Note On
                         ' with velocity 0 ends a note.
@@ -376,7 +376,7 @@ Partial Public Class frmMIDIPlayer
                 ' keys that light are the ones that got falling marks. Change both together.
                 bolChannelIsNote = (intCh1 + 1 <> 10)
                 If bolChannelIsNote = True Then
-                    bolNoteIsTrackUsed = "0,1,2,3,4,5,6,7,".IndexOf(IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrackID).EventInfo(intEventID).InstrumentID & ",") >= 0
+                    bolNoteIsTrackUsed = strShowInstrument.IndexOf(IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrackID).EventInfo(intEventID).InstrumentID & ",") >= 0
                     If bolNoteIsTrackUsed = True Then
                         bolChannelIsNote = (IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrackID).EventInfo(intEventID).Note >= 21 And IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrackID).EventInfo(intEventID).Note <= 108)
                         If bolChannelIsNote = True Then
@@ -394,7 +394,7 @@ Partial Public Class frmMIDIPlayer
                     IXRAVELInstrument.PlayNote(intCh1, IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrackID).EventInfo(intEventID).Note, IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrackID).EventInfo(intEventID).Velocity)
                     bolChannelIsNote = (intCh1 + 1 <> 10)
                     If bolChannelIsNote = True Then
-                        bolNoteIsTrackUsed = "0,1,2,3,4,5,6,7,".IndexOf(IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrackID).EventInfo(intEventID).InstrumentID & ",") >= 0
+                        bolNoteIsTrackUsed = strShowInstrument.IndexOf(IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrackID).EventInfo(intEventID).InstrumentID & ",") >= 0
                         If bolNoteIsTrackUsed = True Then
                             bolChannelIsNote = (IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrackID).EventInfo(intEventID).Note >= 21 And IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrackID).EventInfo(intEventID).Note <= 108)
                             If bolChannelIsNote = True Then
@@ -407,7 +407,7 @@ Partial Public Class frmMIDIPlayer
                     IXRAVELInstrument.StopNote(intCh1, IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrackID).EventInfo(intEventID).Note, IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrackID).EventInfo(intEventID).Velocity)
                     bolChannelIsNote = (intCh1 + 1 <> 10)
                     If bolChannelIsNote = True Then
-                        bolNoteIsTrackUsed = "0,1,2,3,4,5,6,7,".IndexOf(IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrackID).EventInfo(intEventID).InstrumentID & ",") >= 0
+                        bolNoteIsTrackUsed = strShowInstrument.IndexOf(IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrackID).EventInfo(intEventID).InstrumentID & ",") >= 0
                         If bolNoteIsTrackUsed = True Then
                             bolChannelIsNote = (IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrackID).EventInfo(intEventID).Note >= 21 And IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrackID).EventInfo(intEventID).Note <= 108)
                             If bolChannelIsNote = True Then

@@ -335,11 +335,11 @@ Partial Public Class frmMIDIPlayer
         Gra2d = Graphics.FromImage(Bmp)
 
         For y = 21 To 108
-            ' The list holds the white-key MIDI numbers from 21 to 108. Every entry ends in a
+            ' StrWhite holds the white-key MIDI numbers from 21 to 108. Every entry ends in a
             ' comma, so searching for y & "," matches whole entries, and within 21 to 108 no
             ' number's text is the tail of another entry. A range starting below 10 would break
             ' this, since "1," occurs inside "21,".
-            If "21,23,24,26,28,29,31,33,35,36,38,40,41,43,45,47,48,50,52,53,55,57,59,60,62,64,65,67,69,71,72,74,76,77,79,81,83,84,86,88,89,91,93,95,96,98,100,101,103,105,107,108,".IndexOf(y & ",") >= 0 Then
+            If StrWhite.IndexOf(y & ",") >= 0 Then
                 ' Multiples of 12 are the C keys, and each gets a band as wide as a white key,
                 ' centred on the key. Remainder 5 marks the F keys, which get a one-pixel red line
                 ' at their left edge. Other white keys get a white one.
@@ -414,7 +414,7 @@ Partial Public Class frmMIDIPlayer
             ' The stored x sits two pixels left of the key control, one pixel further left than
             ' the guide lines drawn above.
             arrayNoteKeyInfo(y).x = panKey.Controls("Note" & (y + 21)).Left - 2
-            If "21,23,24,26,28,29,31,33,35,36,38,40,41,43,45,47,48,50,52,53,55,57,59,60,62,64,65,67,69,71,72,74,76,77,79,81,83,84,86,88,89,91,93,95,96,98,100,101,103,105,107,108,".IndexOf((y + 21) & ",") >= 0 Then
+            If StrWhite.IndexOf((y + 21) & ",") >= 0 Then
                 arrayNoteKeyInfo(y).white = True
                 arrayNoteKeyInfo(y).width = Note21.Width
             Else
