@@ -188,7 +188,7 @@ Partial Public Class frmMIDIPlayer
         ' Nothing means no note-on event has a finger other than "0".
         Dim bytFingers As Byte() = GetFingersArray()
         If bytFingers Is Nothing Then
-            MsgBox("您尚未标记任何指法,所以不能保存指法。", 48, "YOPOYA保存指法")
+            MsgBox("您尚未标记任何指法,所以不能保存指法。", MsgBoxStyle.Exclamation, "YOPOYA保存指法")
             Exit Sub
         End If
         Dim arrayMidiFile As stucMIDIInfoArray = ReadMIDIFileToArray(IXRAVELMidiInfo.MIDIFile)
@@ -326,7 +326,7 @@ Partial Public Class frmMIDIPlayer
             writer.Write(bytMIDIFile)
             writer.Close()
             FileSteam.Close()
-            MsgBox("指法保存完毕", 64, "YOPOYA保存指法")
+            MsgBox("指法保存完毕", MsgBoxStyle.Information, "YOPOYA保存指法")
         End With
     End Sub
     ''' <summary>
