@@ -233,8 +233,7 @@ Partial Public Class frmMIDIPlayer
             Next
 
 
-            Dim lngFingersLength As Integer = bytFingers.Length '指法长度，不计头信息
-            Dim bytVarLengthArray As Byte() = GetVarLengthArray(lngFingersLength)
+            Dim bytVarLengthArray As Byte() = GetVarLengthArray(bytFingers.Length) '指法长度，不计头信息
             ' There are 25 fixed bytes before the text length: an 8-byte chunk header, delta 0, FF
             ' 03 0A, ten name bytes, delta 0, and FF 01. Four end-of-track bytes follow the data.
             ' For example, 3 fingered notes give 12 data bytes and a 1-byte length, so the total
@@ -496,8 +495,7 @@ Partial Public Class frmMIDIPlayer
         With IXRAVELMidiInfo.MidiInfo
             Dim tintTrack As Integer = FingerSprite(sintFingerSprite).trackID '赋值
             Dim tintEventID As Integer = FingerSprite(sintFingerSprite).eventID '赋值
-            Dim tstrMenuName As String = tsmiSender.Name
-            Select Case tstrMenuName
+            Select Case tsmiSender.Name
                 Case "FingerR0"
                     .TrackInfo(tintTrack).EventInfo(tintEventID).Fingers = "0"
                 Case "FingerR1"
