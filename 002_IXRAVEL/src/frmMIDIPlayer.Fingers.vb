@@ -219,16 +219,16 @@ Partial Public Class frmMIDIPlayer
                 tbytTracksCount.CopyTo(bytMIDIFile, 10)
             End If
             ' Write position, starting just after the header.
-            Dim lngLastTrackID As Integer = 14
+            Dim intWritePosition As Integer = 14
             ' Copies every track except the old fingering track, in file order. This assumes
             ' bytTracks is indexed the same way as TrackInfo.
             For tintTrackID As UShort = 0 To .TrackInfo.Length - 1
                 If Not .TrackInfo(tintTrackID).Title = "YOPOYA指法" Then
                     ReDim Preserve bytMIDIFile(bytMIDIFile.Length + bytTracks(tintTrackID).Length - 1)
                     For tintEvent = 0 To bytTracks(tintTrackID).Length - 1
-                        bytMIDIFile(lngLastTrackID + tintEvent) = bytTracks(tintTrackID)(tintEvent)
+                        bytMIDIFile(intWritePosition + tintEvent) = bytTracks(tintTrackID)(tintEvent)
                     Next
-                    lngLastTrackID = bytMIDIFile.Length
+                    intWritePosition = bytMIDIFile.Length
                 End If
             Next
 
@@ -313,10 +313,10 @@ Partial Public Class frmMIDIPlayer
             bytNewTrack(intTrack + 3) = 0
 
             ' The new track is always appended last, after all copied tracks.
-            lngLastTrackID = bytMIDIFile.Length
+            intWritePosition = bytMIDIFile.Length
             ReDim Preserve bytMIDIFile(bytMIDIFile.Length + bytNewTrack.Length - 1)
             For tintEvent = 0 To bytNewTrack.Length - 1
-                bytMIDIFile(lngLastTrackID + tintEvent) = bytNewTrack(tintEvent)
+                bytMIDIFile(intWritePosition + tintEvent) = bytNewTrack(tintEvent)
             Next
             ' Truncate overwrites the open MIDI file in place and requires that the file already
             ' exists.
