@@ -246,7 +246,7 @@ Partial Public Class frmMIDIPlayer
     ''' nothing instead of rendering twice at once.
     ''' </summary>
     Private Sub TimerShow_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles TimerShow.Elapsed
-        Dim intScore As Integer
+        Dim intPlayedNoteCount As Integer
 
         If Threading.Interlocked.CompareExchange(LockTimerShow, 1, 0) = 0 Then
             Try
@@ -263,12 +263,12 @@ Partial Public Class frmMIDIPlayer
                                 UpdateTrackBar(MidiPlayer.TickNum)
                             End If
                         End If
-                        intScore = MidiPlayer.PlayedNoteCount
+                        intPlayedNoteCount = MidiPlayer.PlayedNoteCount
                         ' When no notes have been played yet, the divisor becomes 1 and the rate shows
                         ' 0%. Example: 45 hits of 60 played gives 75%.
-                        If intScore = 0 Then intScore = 1
+                        If intPlayedNoteCount = 0 Then intPlayedNoteCount = 1
 
-                        SetControlProperty(lblScore.Parent, lblScore, "Text", "命中率:" & CInt(MidiPlayer.GetHitedNoteCount / intScore * 100) & "% 得分:" & MidiPlayer.GetHitedNoteScore)
+                        SetControlProperty(lblScore.Parent, lblScore, "Text", "命中率:" & CInt(MidiPlayer.GetHitedNoteCount / intPlayedNoteCount * 100) & "% 得分:" & MidiPlayer.GetHitedNoteScore)
 
 
                 End Select
