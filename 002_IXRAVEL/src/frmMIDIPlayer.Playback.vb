@@ -228,7 +228,7 @@ Partial Public Class frmMIDIPlayer
     ''' means a slower or busier machine.
     ''' </summary>
     Private Function GetCPUSpeed() As Long
-        Dim n As Integer, a As Long = DateAndTime.Now.Ticks
+        Dim n As Integer, lngStartTicks As Long = DateAndTime.Now.Ticks
 
         For n = 0 To 300
 
@@ -236,7 +236,7 @@ Partial Public Class frmMIDIPlayer
             Application.DoEvents()
         Next
 
-        Return DateAndTime.Now.Ticks - a
+        Return DateAndTime.Now.Ticks - lngStartTicks
 
     End Function
 
