@@ -177,16 +177,16 @@ Partial Public Class frmMIDIPlayer
         r = 255 / Bmp.Height
         ' The channel variables carry over from block to block, so each block sets the channels it
         ' keeps constant before its loop.
-        B1 = 0
-        R1 = 255
+        R1 = 0
+        B1 = 255
         ' Row Bmp.Height lies just outside the bitmap, so the first pass is clipped and draws
         ' nothing.
         For y = Bmp.Height To 0 Step -1
             A1 = y * r
             G1 = y * r
-            ' Color.FromArgb takes alpha, red, green, blue, so B1 lands in the red channel and R1
-            ' in the blue one. Here red is 0, blue is 255 and green rises with alpha.
-            c = Color.FromArgb(A1, B1, G1, R1)
+            ' Color.FromArgb takes alpha, red, green and blue. Here red is 0, blue is 255 and green
+            ' rises with alpha.
+            c = Color.FromArgb(A1, R1, G1, B1)
             Gra2d.DrawLine(New Pen(c, 1), 0, y, Note21.Width, y)
         Next
         Try
@@ -199,14 +199,14 @@ Partial Public Class frmMIDIPlayer
         Bmp = New Bitmap(Note21.Width, pbxMain.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
         Gra2d = Graphics.FromImage(Bmp)
 
-        R1 = 0
+        B1 = 0
         For y = Bmp.Height To 0 Step -1
             A1 = y * r
             ' Red, green and blue scale from 0 at the top to 239, 182 and 98 at the bottom.
-            B1 = y * 239 / Bmp.Height
+            R1 = y * 239 / Bmp.Height
             G1 = y * 182 / Bmp.Height
-            R1 = y * 98 / Bmp.Height
-            c = Color.FromArgb(A1, B1, G1, R1)
+            B1 = y * 98 / Bmp.Height
+            c = Color.FromArgb(A1, R1, G1, B1)
             Gra2d.DrawLine(New Pen(c, 1), 0, y, Note21.Width, y)
         Next
         Try
@@ -219,13 +219,13 @@ Partial Public Class frmMIDIPlayer
         Bmp = New Bitmap(Note21.Width, pbxMain.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
         Gra2d = Graphics.FromImage(Bmp)
 
-        R1 = 0
+        B1 = 0
         For y = Bmp.Height To 0 Step -1
             A1 = y * r
-            B1 = y * r
+            R1 = y * r
             G1 = y * r
             ' Red and green follow alpha while blue stays 0.
-            c = Color.FromArgb(A1, B1, G1, R1)
+            c = Color.FromArgb(A1, R1, G1, B1)
             Gra2d.DrawLine(New Pen(c, 1), 0, y, Note21.Width, y)
         Next
         Try
@@ -239,12 +239,12 @@ Partial Public Class frmMIDIPlayer
         Gra2d = Graphics.FromImage(Bmp)
 
         G1 = 0
-        R1 = 0
+        B1 = 0
         For y = Bmp.Height To 0 Step -1
             A1 = y * r
-            B1 = y * r
+            R1 = y * r
             ' Only red follows alpha; green and blue stay 0.
-            c = Color.FromArgb(A1, B1, G1, R1)
+            c = Color.FromArgb(A1, R1, G1, B1)
             Gra2d.DrawLine(New Pen(c, 1), 0, y, Note21.Width, y)
         Next
         Try
@@ -254,16 +254,16 @@ Partial Public Class frmMIDIPlayer
         End Try
 
         'b 
-        B1 = 0
+        R1 = 0
         ' Same colours as the white note-on gradient, now at black-key width. Blue goes back to
         ' 255 after the hit blocks set it to 0.
-        R1 = 255
+        B1 = 255
         Bmp = New Bitmap(Note22.Width, pbxMain.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
         Gra2d = Graphics.FromImage(Bmp)
         For y = Bmp.Height To 0 Step -1
             A1 = y * r
             G1 = y * r
-            c = Color.FromArgb(A1, B1, G1, R1)
+            c = Color.FromArgb(A1, R1, G1, B1)
             Gra2d.DrawLine(New Pen(c, 1), 0, y, Note22.Width, y)
         Next
         Try
@@ -276,14 +276,14 @@ Partial Public Class frmMIDIPlayer
         Bmp = New Bitmap(Note22.Width, pbxMain.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
         Gra2d = Graphics.FromImage(Bmp)
 
-        R1 = 0
+        B1 = 0
         For y = Bmp.Height To 0 Step -1
             A1 = y * r
             ' The same orange as the white-key hit: 239, 182 and 98 at the bottom.
-            B1 = y * 239 / Bmp.Height
+            R1 = y * 239 / Bmp.Height
             G1 = y * 182 / Bmp.Height
-            R1 = y * 98 / Bmp.Height
-            c = Color.FromArgb(A1, B1, G1, R1)
+            B1 = y * 98 / Bmp.Height
+            c = Color.FromArgb(A1, R1, G1, B1)
             Gra2d.DrawLine(New Pen(c, 1), 0, y, Note22.Width, y)
         Next
         Try
@@ -297,12 +297,12 @@ Partial Public Class frmMIDIPlayer
         Bmp = New Bitmap(Note22.Width, pbxMain.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
         Gra2d = Graphics.FromImage(Bmp)
 
-        R1 = 0
+        B1 = 0
         For y = Bmp.Height To 0 Step -1
             A1 = y * r
             G1 = y * r
-            B1 = y * r
-            c = Color.FromArgb(A1, B1, G1, R1)
+            R1 = y * r
+            c = Color.FromArgb(A1, R1, G1, B1)
             Gra2d.DrawLine(New Pen(c, 1), 0, y, Note22.Width, y)
         Next
         Try
@@ -316,11 +316,11 @@ Partial Public Class frmMIDIPlayer
         Gra2d = Graphics.FromImage(Bmp)
 
         G1 = 0
-        R1 = 0
+        B1 = 0
         For y = Bmp.Height To 0 Step -1
             A1 = y * r
-            B1 = y * r
-            c = Color.FromArgb(A1, B1, G1, R1)
+            R1 = y * r
+            c = Color.FromArgb(A1, R1, G1, B1)
             Gra2d.DrawLine(New Pen(c, 1), 0, y, Note22.Width, y)
         Next
         Try
@@ -345,26 +345,26 @@ Partial Public Class frmMIDIPlayer
                 ' at their left edge. Other white keys get a white one.
                 If y Mod 12 = 0 Then
 
-                    ' With the channel order above, C keys below middle C are blue of rising
+                    ' C keys below middle C are blue of rising
                     ' strength: y = 24, 36, 48 give blue 100, 135, 170. Middle C (60) is pure
                     ' blue. Higher C keys add equal red and green with blue at 255: y = 72 gives
                     ' 70, y = 108 gives 175.
                     Select Case y \ 12
                         Case Is < 5
-                            B1 = 0
-                            G1 = B1
-                            R1 = 100 + (y \ 12 - 2) * 35
+                            R1 = 0
+                            G1 = R1
+                            B1 = 100 + (y \ 12 - 2) * 35
                         Case 5
-                            B1 = 0
+                            R1 = 0
                             G1 = 0
-                            R1 = 255
+                            B1 = 255
                         Case Is > 5
-                            B1 = 70 + (y \ 12 - 6) * 35
-                            G1 = B1
-                            R1 = 255
+                            R1 = 70 + (y \ 12 - 6) * 35
+                            G1 = R1
+                            B1 = 255
                     End Select
 
-                    Gra2d.DrawLine(New Pen(Color.FromArgb(255, B1, G1, R1), Note21.Width), panKey.Controls("Note" & y).Left - 1 + CInt(Note21.Width / 2), 0, panKey.Controls("Note" & y).Left - 1 + CInt(Note21.Width / 2), pbxMain.Height)
+                    Gra2d.DrawLine(New Pen(Color.FromArgb(255, R1, G1, B1), Note21.Width), panKey.Controls("Note" & y).Left - 1 + CInt(Note21.Width / 2), 0, panKey.Controls("Note" & y).Left - 1 + CInt(Note21.Width / 2), pbxMain.Height)
                 ElseIf y Mod 12 = 5 Then
 
                     Gra2d.DrawLine(New Pen(Color.FromArgb(255, 255, 0, 0), 1), panKey.Controls("Note" & y).Left - 1, 0, panKey.Controls("Note" & y).Left - 1, pbxMain.Height)
