@@ -358,11 +358,11 @@ Partial Public Class frmMIDIPlayer
                 With IXRAVELMidiInfo
                     NowBarID = .PlayingBarID
                 End With
-                Dim tmpX As Integer
-                Dim tmpD As Integer
-                Dim tmpSum As Integer
+                Dim intNowBarX As Integer
+                Dim intStaffX As Integer
+                Dim intStaffLength As Integer
                 ' Finds the current bar's sprite and pins it at one third of the width plus the
-                ' in-bar offset. If no sprite matches NowBarID, tmpX stays 0 and the other bars
+                ' in-bar offset. If no sprite matches NowBarID, intNowBarX stays 0 and the other bars
                 ' are laid out from X 0.
                 For i = 0 To arrayBarStaffSprite.Length - 1
                     If arrayBarStaffSprite(i).eventID = NowBarID Then
@@ -374,7 +374,7 @@ Partial Public Class frmMIDIPlayer
                         If NowBarID = 0 Then
                             arrayBarStaffSprite(i).position.X = arrayBarStaffSprite(i).position.X - 7
                         End If
-                        tmpX = arrayBarStaffSprite(i).position.X
+                        intNowBarX = arrayBarStaffSprite(i).position.X
                         Exit For
                     End If
                 Next
@@ -384,23 +384,23 @@ Partial Public Class frmMIDIPlayer
                             If arrayBarStaffSprite(i).eventID <> NowBarID Then
                                 With IXRAVELMidiInfo.MidiInfo
                                     ' Places other bars relative to the current bar's X. Example:
-                                    ' tmpX 300, current PositionInStaff.X 400 and width 120, bar
+                                    ' intNowBarX 300, current PositionInStaff.X 400 and width 120, bar
                                     ' at 520 with width 100 gives 300 + 120 - 100 + 120 = 440.
-                                    arrayBarStaffSprite(i).position.X = tmpX + ((.BarLine(arrayBarStaffSprite(i).eventID).PositionInStaff.X - .BarLine(NowBarID).PositionInStaff.X) _
+                                    arrayBarStaffSprite(i).position.X = intNowBarX + ((.BarLine(arrayBarStaffSprite(i).eventID).PositionInStaff.X - .BarLine(NowBarID).PositionInStaff.X) _
                                     - .BarLine(arrayBarStaffSprite(i).eventID).StaffWidth _
                                     + .BarLine(NowBarID).StaffWidth)
                                     arrayBarStaffSprite(i).position.Y = .BarLine(arrayBarStaffSprite(i).eventID).PositionInStaff.Y
                                 End With
                             End If
                             With IXRAVELMidiInfo.MidiInfo
-                                ' A bar at or before the current one is hidden once tmpD drops
+                                ' A bar at or before the current one is hidden once intStaffX drops
                                 ' below minus the current bar's width. Example: width 900 gives
                                 ' 300; a bar 500 px behind gives -200, hidden if that width is
                                 ' 150. Nothing here shows it again.
-                                tmpD = pbxMain.Width * 1 / 3 - (.BarLine(NowBarID).PositionInStaff.X - .BarLine(arrayBarStaffSprite(i).eventID).PositionInStaff.X)
-                                tmpSum = .BarLine(NowBarID).StaffWidth
+                                intStaffX = pbxMain.Width * 1 / 3 - (.BarLine(NowBarID).PositionInStaff.X - .BarLine(arrayBarStaffSprite(i).eventID).PositionInStaff.X)
+                                intStaffLength = .BarLine(NowBarID).StaffWidth
                             End With
-                            If arrayBarStaffSprite(i).eventID <= NowBarID And tmpD < -tmpSum Then
+                            If arrayBarStaffSprite(i).eventID <= NowBarID And intStaffX < -intStaffLength Then
                                 arrayBarStaffSprite(i).show = False
                             End If
                             If arrayBarStaffSprite(i).show Then
