@@ -13,17 +13,17 @@ Partial Public Class frmMIDIPlayer
 
         ' Width of one white key: the form width split over the 52 white keys, rounded up. For
         ' example, Width 1040 gives 20.
-        Dim WhiteCount As Integer = (Width + 51) \ 52
+        WhiteNoteWidth = (Width + 51) \ 52
         ' The / operator yields a Double, and assigning it to an Integer rounds it. For example,
         ' 20 * 80 / 12 = 133.3 becomes 133.
-        BlackNoteHeight = WhiteCount * 80 / 12
-        BlackNoteWidth = WhiteCount * 8 / 12
+        WhiteNoteHeight = WhiteNoteWidth * 80 / 12
+        BlackNoteWidth = WhiteNoteWidth * 8 / 12
         ' Keeps the black-key centring offset below whole. With 20, the width is 13, and 40 - 1 -
         ' 13 = 26 halves to 13.
-        If (WhiteCount * 2 - 1 - BlackNoteWidth) Mod 2 > 0 Then
+        If (WhiteNoteWidth * 2 - 1 - BlackNoteWidth) Mod 2 > 0 Then
             BlackNoteWidth -= 1
         End If
-        WhiteNoteHeight = BlackNoteWidth * 50 / 8
+        BlackNoteHeight = BlackNoteWidth * 50 / 8
 
         'resize trackbar
         trkbarPosition.Left = 2
@@ -38,17 +38,17 @@ Partial Public Class frmMIDIPlayer
         pbxMain.Left = 2
         pbxMain.Top = trkbarPosition.Top + trkbarPosition.Height + 2
         pbxMain.Width = Width
-        pbxMain.Height = Height - pbxMain.Top - BlackNoteHeight
+        pbxMain.Height = Height - pbxMain.Top - WhiteNoteHeight
         'resize panKey
         panKey.Left = pbxMain.Left
         panKey.Top = pbxMain.Top + pbxMain.Height + 2
         panKey.Width = pbxMain.Width
-        panKey.Height = BlackNoteHeight
+        panKey.Height = WhiteNoteHeight
         'resize note A0
-        Note21.Left = (Width - (WhiteCount * 52 - 51)) \ 2
+        Note21.Left = (Width - (WhiteNoteWidth * 52 - 51)) \ 2
         Note21.Top = -1
-        Note21.Width = WhiteCount
-        Note21.Height = BlackNoteHeight
+        Note21.Width = WhiteNoteWidth
+        Note21.Height = WhiteNoteHeight
         'resize others
         Dim i As Integer
         For i = 22 To 108
@@ -59,17 +59,17 @@ Partial Public Class frmMIDIPlayer
                 ' key between. Each key must already be placed before the next, so the ascending
                 ' loop order matters.
                 If StrWhite.IndexOf(i - 1 & ",") >= 0 Then
-                    panKey.Controls("Note" & i).Left = panKey.Controls("Note" & i - 1).Left + WhiteCount - 1
+                    panKey.Controls("Note" & i).Left = panKey.Controls("Note" & i - 1).Left + WhiteNoteWidth - 1
                 Else
-                    panKey.Controls("Note" & i).Left = panKey.Controls("Note" & i - 2).Left + WhiteCount - 1
+                    panKey.Controls("Note" & i).Left = panKey.Controls("Note" & i - 2).Left + WhiteNoteWidth - 1
                 End If
-                panKey.Controls("Note" & i).Width = WhiteCount
-                panKey.Controls("Note" & i).Height = BlackNoteHeight
+                panKey.Controls("Note" & i).Width = WhiteNoteWidth
+                panKey.Controls("Note" & i).Height = WhiteNoteHeight
             Else
                 ' Centres the black key over the join of its white neighbours.
-                panKey.Controls("Note" & i).Left = panKey.Controls("Note" & i - 1).Left + (WhiteCount * 2 - 1 - BlackNoteWidth) / 2
+                panKey.Controls("Note" & i).Left = panKey.Controls("Note" & i - 1).Left + (WhiteNoteWidth * 2 - 1 - BlackNoteWidth) / 2
                 panKey.Controls("Note" & i).Width = BlackNoteWidth
-                panKey.Controls("Note" & i).Height = WhiteNoteHeight
+                panKey.Controls("Note" & i).Height = BlackNoteHeight
             End If
         Next
         Try
