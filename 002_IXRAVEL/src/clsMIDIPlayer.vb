@@ -106,7 +106,7 @@ Public Class clsMIDIPlayer
     ''' TickNum / PlaySpeedParameter. Example: TickNum 3000 at speed 1.5 gives 2000, so with
     ''' ShowToPlayTime 4000 the bar must start at 6000 or later. Returns 0 when no bar qualifies.
     ''' </summary>
-    ReadOnly Property BarLineIDToTickNum(ByVal intTickNum) As Integer
+    ReadOnly Property TickNumToBarLineID(ByVal intTickNum) As Integer
         Get
             For MI As Integer = 0 To IXRAVELMidiInfo.MidiInfo.BarLine.Length - 1
                 If IXRAVELMidiInfo.MidiInfo.BarLine(MI).StartTime - MidiPlayer.ShowToPlayTime >= (MidiPlayer.TickNum / MidiPlayer.PlaySpeedParameter) Then

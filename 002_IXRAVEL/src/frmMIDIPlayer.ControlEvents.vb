@@ -118,7 +118,7 @@ Partial Public Class frmMIDIPlayer
         '需要刷新整个界面
         modMain.ClearKeyboard()
         ' ShowBarLineID must be updated before ShowStaticNote redraws.
-        IXRAVELMidiInfo.ShowBarLineID = MidiPlayer.BarLineIDToTickNum(MidiPlayer.TickNum)
+        IXRAVELMidiInfo.ShowBarLineID = MidiPlayer.TickNumToBarLineID(MidiPlayer.TickNum)
         Call ShowStaticNote()
 
         MidiPlayer.UploadScore = False

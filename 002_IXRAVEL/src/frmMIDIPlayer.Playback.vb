@@ -523,7 +523,7 @@ Partial Public Class frmMIDIPlayer
                 UpdateTrackBar(MidiPlayer.TickNum)
                 ' The bar-line cursor is moved back together with TickNum, so bar lines ahead of A
                 ' are shown again.
-                IXRAVELMidiInfo.ShowBarLineID = MidiPlayer.BarLineIDToTickNum(MidiPlayer.TickNum)
+                IXRAVELMidiInfo.ShowBarLineID = MidiPlayer.TickNumToBarLineID(MidiPlayer.TickNum)
                 MidiPlayer.PlayStatus = MidiPlayStatus.Paused
             End If
         End If

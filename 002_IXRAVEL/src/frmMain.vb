@@ -1274,7 +1274,7 @@ EndLoop:
                     _frmMIDIPlayer.UpdateTrackBar(MidiPlayer.TickNum)
 
                     ' A result above 65535 or below 0 throws on conversion to UShort.
-                    IXRAVELMidiInfo.ShowBarLineID = CType(MidiPlayer.BarLineIDToTickNum(MidiPlayer.TickNum), UShort)
+                    IXRAVELMidiInfo.ShowBarLineID = CType(MidiPlayer.TickNumToBarLineID(MidiPlayer.TickNum), UShort)
 
                     _frmMIDIPlayer.ShowStaticNote()
                     ' Jumping bars turns off score upload.
@@ -1290,7 +1290,7 @@ EndLoop:
 
                     _frmMIDIPlayer.UpdateTrackBar(MidiPlayer.TickNum)
 
-                    IXRAVELMidiInfo.ShowBarLineID = CType(MidiPlayer.BarLineIDToTickNum(MidiPlayer.TickNum), UShort)
+                    IXRAVELMidiInfo.ShowBarLineID = CType(MidiPlayer.TickNumToBarLineID(MidiPlayer.TickNum), UShort)
                     _frmMIDIPlayer.ShowStaticNote()
                     MidiPlayer.UploadScore = False
                 End If
