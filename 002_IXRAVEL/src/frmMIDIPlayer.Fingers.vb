@@ -353,11 +353,11 @@ Partial Public Class frmMIDIPlayer
         ElseIf intLength > 16383 Then
             bytReturnArray = {}
             ReDim bytReturnArray(2)
-            Dim uint2MiByte As UInt16 = intLength \ 16384
-            Dim uint16kByte As UInt16 = (intLength - 16384 * uint2MiByte) \ 128
-            Dim uint1Byte As UInt16 = intLength - 16384 * uint2MiByte - 128 * uint16kByte
-            bytReturnArray(0) = uint2MiByte Or &H80
-            bytReturnArray(1) = uint16kByte Or &H80
+            Dim uint16kByte As UInt16 = intLength \ 16384
+            Dim uint128Byte As UInt16 = (intLength - 16384 * uint16kByte) \ 128
+            Dim uint1Byte As UInt16 = intLength - 16384 * uint16kByte - 128 * uint128Byte
+            bytReturnArray(0) = uint16kByte Or &H80
+            bytReturnArray(1) = uint128Byte Or &H80
             bytReturnArray(2) = uint1Byte
         ElseIf intLength > 127 Then
             bytReturnArray = {}
@@ -386,30 +386,30 @@ Partial Public Class frmMIDIPlayer
             bytReturnArray = {}
             ReDim bytReturnArray(3)
             '我暂时做一个4的
-            Dim uint2MiByte As UInt16 = intLength \ 16777216
-            Dim uint16kByte As UInt16 = (intLength - 16777216 * uint2MiByte) \ 65536
-            Dim uint128Byte As UInt16 = (intLength - 16777216 * uint2MiByte - 65536 * uint16kByte) \ 256
-            Dim uint1Byte As UInt16 = intLength - 16777216 * uint2MiByte - 65536 * uint16kByte - 256 * uint128Byte
-            bytReturnArray(0) = uint2MiByte
-            bytReturnArray(1) = uint16kByte
-            bytReturnArray(2) = uint128Byte
+            Dim uint16MiByte As UInt16 = intLength \ 16777216
+            Dim uint64kByte As UInt16 = (intLength - 16777216 * uint16MiByte) \ 65536
+            Dim uint256Byte As UInt16 = (intLength - 16777216 * uint16MiByte - 65536 * uint64kByte) \ 256
+            Dim uint1Byte As UInt16 = intLength - 16777216 * uint16MiByte - 65536 * uint64kByte - 256 * uint256Byte
+            bytReturnArray(0) = uint16MiByte
+            bytReturnArray(1) = uint64kByte
+            bytReturnArray(2) = uint256Byte
             bytReturnArray(3) = uint1Byte
         ElseIf intLength > 65535 Then
             bytReturnArray = {}
             ReDim bytReturnArray(2)
-            Dim uint2MiByte As UInt16 = intLength \ 65536
-            Dim uint16kByte As UInt16 = (intLength - 65536 * uint2MiByte) \ 256
-            Dim uint1Byte As UInt16 = intLength - 65536 * uint2MiByte - 256 * uint16kByte
-            bytReturnArray(0) = uint2MiByte
-            bytReturnArray(1) = uint16kByte
+            Dim uint64kByte As UInt16 = intLength \ 65536
+            Dim uint256Byte As UInt16 = (intLength - 65536 * uint64kByte) \ 256
+            Dim uint1Byte As UInt16 = intLength - 65536 * uint64kByte - 256 * uint256Byte
+            bytReturnArray(0) = uint64kByte
+            bytReturnArray(1) = uint256Byte
             bytReturnArray(2) = uint1Byte
         ElseIf intLength > 255 Then
             bytReturnArray = {}
             ReDim bytReturnArray(1)
             ' Example: 300 = 1 * 256 + 44, which gives 01 2C.
-            Dim uint128Byte As UInt16 = intLength \ 256
-            Dim uint1Byte As UInt16 = intLength - 256 * uint128Byte
-            bytReturnArray(0) = uint128Byte
+            Dim uint256Byte As UInt16 = intLength \ 256
+            Dim uint1Byte As UInt16 = intLength - 256 * uint256Byte
+            bytReturnArray(0) = uint256Byte
             bytReturnArray(1) = uint1Byte
         Else
             bytReturnArray = {}
