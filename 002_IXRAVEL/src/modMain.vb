@@ -214,7 +214,7 @@ Module modMain
         If Not IXRAVELNet.MusicWorld.CurrentUserInfo.SessionKey Is Nothing Then
             Dim ByteData(7) As Byte
             Array.Copy(IXRAVELNet.MusicWorld.CurrentUserInfo.SessionKey, 0, ByteData, 0, 8)
-            IXRAVELNet.SendToServer(1, 14, ByteData, False)
+            IXRAVELNet.SendToServer(ModuleID.MemberShip, clsNet.NetSubCode.ExitApplication, ByteData, False)
         End If
     End Sub
     Private Sub MidiPlayer_ABPositionChange() Handles MidiPlayer.ABPositionChange
