@@ -305,43 +305,43 @@ Module modMain
                     For i = 0 To arraySprite.Length - 1
                         If arraySprite(i).show Then
                             If arraySprite(i).note = Note And arraySprite(i).hitType = -1 Then
-                                Dim [Like] As Integer = Math.Abs(arraySprite(i).position.Y - .pbxMain.Height)
-                                If [Like] <= 20 Then
-                                    If [Like] <= 5 Then
-                                        If Not HaveCloserHit(Note, i, [Like]) Then
+                                Dim intDistance As Integer = Math.Abs(arraySprite(i).position.Y - .pbxMain.Height)
+                                If intDistance <= 20 Then
+                                    If intDistance <= 5 Then
+                                        If Not HaveCloserHit(Note, i, intDistance) Then
                                             arraySprite(i).hitType = 5
                                             MidiPlayer.HitedNoteInfo.cleanHitCount = MidiPlayer.HitedNoteInfo.cleanHitCount + 1
-                                            MidiPlayer.HitedNoteInfo.cleanHitScore = MidiPlayer.HitedNoteInfo.cleanHitScore + 22 - [Like]
+                                            MidiPlayer.HitedNoteInfo.cleanHitScore = MidiPlayer.HitedNoteInfo.cleanHitScore + 22 - intDistance
                                             HitType = 5
                                             Exit For
                                         End If
-                                    ElseIf [Like] <= 10 Then
-                                        If Not HaveCloserHit(Note, i, [Like]) Then
+                                    ElseIf intDistance <= 10 Then
+                                        If Not HaveCloserHit(Note, i, intDistance) Then
                                             arraySprite(i).hitType = 4
                                             MidiPlayer.HitedNoteInfo.hitCount = MidiPlayer.HitedNoteInfo.hitCount + 1
-                                            MidiPlayer.HitedNoteInfo.hitScore = MidiPlayer.HitedNoteInfo.hitScore + 22 - [Like]
+                                            MidiPlayer.HitedNoteInfo.hitScore = MidiPlayer.HitedNoteInfo.hitScore + 22 - intDistance
                                             HitType = 4
                                             Exit For
                                         End If
-                                    ElseIf [Like] <= 15 Then
-                                        If Not HaveCloserHit(Note, i, [Like]) Then
+                                    ElseIf intDistance <= 15 Then
+                                        If Not HaveCloserHit(Note, i, intDistance) Then
                                             arraySprite(i).hitType = 3
                                             MidiPlayer.HitedNoteInfo.goodCount = MidiPlayer.HitedNoteInfo.goodCount + 1
-                                            MidiPlayer.HitedNoteInfo.goodScore = MidiPlayer.HitedNoteInfo.goodScore + 22 - [Like]
+                                            MidiPlayer.HitedNoteInfo.goodScore = MidiPlayer.HitedNoteInfo.goodScore + 22 - intDistance
                                             HitType = 3
                                             Exit For
                                         End If
-                                    ElseIf [Like] <= 20 Then
-                                        If Not HaveCloserHit(Note, i, [Like]) Then
+                                    ElseIf intDistance <= 20 Then
+                                        If Not HaveCloserHit(Note, i, intDistance) Then
                                             arraySprite(i).hitType = 2
                                             MidiPlayer.HitedNoteInfo.missCount = MidiPlayer.HitedNoteInfo.missCount + 1
-                                            MidiPlayer.HitedNoteInfo.missScore = MidiPlayer.HitedNoteInfo.missScore + 22 - [Like]
+                                            MidiPlayer.HitedNoteInfo.missScore = MidiPlayer.HitedNoteInfo.missScore + 22 - intDistance
                                             HitType = 2
                                             Exit For
                                         End If
                                     End If
-                                ElseIf [Like] <= 30 Then
-                                    If Not HaveCloserHit(Note, i, [Like]) Then
+                                ElseIf intDistance <= 30 Then
+                                    If Not HaveCloserHit(Note, i, intDistance) Then
                                         arraySprite(i).hitType = 1
                                         MidiPlayer.HitedNoteInfo.faultCount = MidiPlayer.HitedNoteInfo.faultCount + 1
                                         MidiPlayer.HitedNoteInfo.faultScore = MidiPlayer.HitedNoteInfo.faultScore + 1
@@ -391,12 +391,12 @@ Module modMain
         End If
     End Sub
 
-    Private Function HaveCloserHit(Note As Byte, CurSpriteID As Integer, CurTimeDifference As Integer) As Boolean
+    Private Function HaveCloserHit(Note As Byte, CurSpriteID As Integer, intCurDistance As Integer) As Boolean
         For i = 0 To arraySprite.Length - 1
             If arraySprite(i).show And i <> CurSpriteID Then
                 If arraySprite(i).note = Note Then
-                    Dim TimeDifference As Integer = Math.Abs(arraySprite(i).position.Y - _frmMIDIPlayer.pbxMain.Height)
-                    If TimeDifference < CurTimeDifference Then Return True
+                    Dim intDistance As Integer = Math.Abs(arraySprite(i).position.Y - _frmMIDIPlayer.pbxMain.Height)
+                    If intDistance < intCurDistance Then Return True
                 End If
             End If
         Next
@@ -416,11 +416,11 @@ Module modMain
             With _frmMIDIPlayer
                 For i = 0 To arrayNoteOnSprite.Length - 1
                     If arrayNoteOnSprite(i).note = Note Then
-                        Dim [Like] As Integer
+                        Dim intDistance As Integer
                         For ii = 0 To arraySprite.Length - 1
                             If arraySprite(ii).show And arraySprite(ii).note = Note And arraySprite(ii).hitType > -1 Then
-                                [Like] = Math.Abs(arraySprite(ii).position.Y - arraySprite(ii).height - .pbxMain.Height)
-                                If [Like] <= 5 Then
+                                intDistance = Math.Abs(arraySprite(ii).position.Y - arraySprite(ii).height - .pbxMain.Height)
+                                If intDistance <= 5 Then
                                     MidiPlayer.HitedNoteInfo.KeyOffBonusCount = MidiPlayer.HitedNoteInfo.KeyOffBonusCount + 1
                                     MidiPlayer.HitedNoteInfo.KeyOffBonusScore = MidiPlayer.HitedNoteInfo.KeyOffBonusScore + 1
                                 End If
