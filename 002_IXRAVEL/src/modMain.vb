@@ -757,18 +757,18 @@ Module modMain
         Return False
     End Function
     Public Function GetRoomArrayID(intRoomID As Integer) As Integer
-        Dim blnReturn As Integer = -1
+        Dim intReturn As Integer = -1
         With IXRAVELNet
             If Not .MusicWorld.RoomInfo Is Nothing Then
                 For i = 0 To .MusicWorld.RoomInfo.Length - 1
                     If .MusicWorld.RoomInfo(i).RoomID = intRoomID Then
-                        blnReturn = i
+                        intReturn = i
                         Exit For
                     End If
                 Next
             End If
         End With
-        Return blnReturn
+        Return intReturn
     End Function
 
     Public Function GetUserPortrait(intMemberID As Integer) As Image
