@@ -506,7 +506,7 @@ Module modMain
             If IsNumeric(strSendKeyType) Then
                 .MusicWorld.CurrentUserInfo.SendTextSetupInfo.SendKeyType = CInt(strSendKeyType)
             Else
-                .MusicWorld.CurrentUserInfo.SendTextSetupInfo.SendKeyType = 13
+                .MusicWorld.CurrentUserInfo.SendTextSetupInfo.SendKeyType = Keys.Enter
             End If
         End With
         With _frmMusicWorld
