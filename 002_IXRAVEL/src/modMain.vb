@@ -533,16 +533,13 @@ Module modMain
                 .rtxtSend.ForeColor = Color.FromArgb(intForeColor)
             End If
 
-            Dim bolBold As Boolean = XML.FontBold
-            .lblBold.Tag = IIf(bolBold, 0, 1)
+            .lblBold.Tag = IIf(XML.FontBold, 0, 1)
             .lbl_Click(.lblBold, New EventArgs)
 
-            Dim bolItalic As Boolean = XML.FontItalic
-            .lblItalic.Tag = IIf(bolItalic, 0, 1)
+            .lblItalic.Tag = IIf(XML.FontItalic, 0, 1)
             .lbl_Click(.lblItalic, New EventArgs)
 
-            Dim bolUnderline As Boolean = XML.FontUnderLine
-            .lblUnderline.Tag = IIf(bolUnderline, 0, 1)
+            .lblUnderline.Tag = IIf(XML.FontUnderLine, 0, 1)
             .lbl_Click(.lblUnderline, New EventArgs)
         End With
     End Sub
@@ -744,8 +741,7 @@ Module modMain
     End Function
 
     Public Function IsMasterAgent(intRoomID As Integer, intMemberID As Integer) As Boolean
-        Dim Index As Integer = modMain.GetRoomArrayID(intRoomID)
-        With IXRAVELNet.MusicWorld.RoomInfo(Index)
+        With IXRAVELNet.MusicWorld.RoomInfo(GetRoomArrayID(intRoomID))
             For i = 0 To .MasterAgent.Length - 1
                 If .MasterAgent(i).MemberID = intMemberID And
                         .MasterAgent(i).Activation And
