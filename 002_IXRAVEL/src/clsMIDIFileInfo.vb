@@ -307,7 +307,7 @@ Public Class clsMIDIFileInfo
 
         Dim NumberOfNotes As Integer '音符的个数
         Dim ArrayNoteType As String() '全部的音符种类数组
-        Dim FingersZero As Boolean
+        Dim bolFingers As Boolean
         '检查每个通道的乐器
         For i As Integer = 0 To _MIDIInfo.TrackInfo.Length - 1
             frmProgressBar.myProgress.Maximum = _MIDIInfo.TrackInfo(i).EventInfo.Length - 1
@@ -334,13 +334,13 @@ Public Class clsMIDIFileInfo
                 End If
             Next
             If _MIDIInfo.TrackInfo(i).Title = "YOPOYA指法" Then
-                FingersZero = True
+                bolFingers = True
             End If
         Next
         _MIDIInfo.NumberOfNotes = NumberOfNotes
         ArrayNoteType = _MIDIInfo.NoteType.Split(CChar(";"))
         _MIDIInfo.NumberOfNoteType = ArrayNoteType.Length - 1
-        _MIDIInfo.Fingers = FingersZero
+        _MIDIInfo.Fingers = bolFingers
         frmProgressBar.Dispose()
         arrayFingers = Nothing
     End Sub
