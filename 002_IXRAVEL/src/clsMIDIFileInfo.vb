@@ -621,7 +621,7 @@ Public Class clsMIDIFileInfo
         If Not arrayFingers Is Nothing Then
             For i As Integer = 0 To arrayFingers.Length - 1 Step 4
                 If arrayFingers(i) = intTrackID Then
-                    If CInt(arrayFingers(i + 1) * 256 + arrayFingers(i + 2)) = intEventID Then
+                    If arrayFingers(i + 1) * 256 + arrayFingers(i + 2) = intEventID Then
                         Select Case arrayFingers(i + 3)
                             Case 1
                                 Return ("1")
