@@ -863,8 +863,7 @@ Public Class clsMIDIFileInfo
                             ' The resource mark is 12 bytes: FF59FF50FF59, the 4-byte ID, FF41.
                             If StringTemp.Length = 12 Then
                                 If StringTemp(0) = 255 And StringTemp(1) = 89 And StringTemp(2) = 255 And StringTemp(3) = 80 And StringTemp(4) = 255 And StringTemp(5) = 89 And StringTemp(10) = 255 And StringTemp(11) = 65 Then
-                                    Dim NumberLevel As UInt32 = BitConverter.ToUInt32(StringTemp, 6)
-                                    _MIDIInfo.MIDIResourceID = NumberLevel
+                                    _MIDIInfo.MIDIResourceID = BitConverter.ToUInt32(StringTemp, 6)
                                 End If
                             End If
                             NoteDissected(NoteDissected.Length - 1).desc = CStringToVBString(System.Text.Encoding.Default.GetString(StringTemp))
