@@ -294,7 +294,7 @@ Partial Public Class frmDownloadMIDI
         ' this reply and a quick reply is not cleared. There is no timeout: the timer keeps
         ' ticking until the flag turns True.
         ReceiverMIDIInfo = False
-        IXRAVELNet.SendToServer(1, 26, bytMsg, False)
+        IXRAVELNet.SendToServer(ModuleID.MemberShip, clsNet.NetSubCode.SearchMIDI, bytMsg, False)
 
         TimerReceiveMIDIInfo.Enabled = True
         Me.Text = "从YOPOYA服务器下载MIDI文件 - 正在搜索，请稍候..."
@@ -518,7 +518,7 @@ Partial Public Class frmDownloadMIDI
         byt4Byte.CopyTo(bytMsg, intMsgIndex)
         intMsgIndex += byt4Byte.Length
 
-        IXRAVELNet.SendToServer(1, 27, bytMsg, False)
+        IXRAVELNet.SendToServer(ModuleID.MemberShip, clsNet.NetSubCode.DownloadMIDI, bytMsg, False)
     End Sub
 
     Private Sub dgvMIDIInfo_CellDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvMIDIInfo.CellDoubleClick
