@@ -5,7 +5,7 @@ Imports System.IO
 
 ''' <summary>
 ''' Plays one MIDI file at a time through MCI command strings, always under the alias "music".
-''' Status is 1 after PlayMidiFile and 0 after StopMidi or once MCI reports "stopped".
+''' Status is Playing after PlayMidiFile and Stopped after StopMidi or once MCI reports "stopped".
 ''' </summary>
 Public Class clsMIDIFileAPIPlayer
     ' The callback function is set to 0, so the player
@@ -32,7 +32,7 @@ Public Class clsMIDIFileAPIPlayer
             Call mciSendString("STATUS music MODE", sStatus, 128, 0)
             sStatus = sStatus.Substring(0, 7)
             If sStatus = "stopped" Then
-                m_Status = 0
+                m_Status = enumMIDIPlayerStatus.Stopped
             End If
             Return m_Status
         End Get
@@ -70,7 +70,7 @@ Public Class clsMIDIFileAPIPlayer
                 ' Nothing plays, so the status stays as it was.
                 Exit Sub
             End If
-            m_Status = 1
+            m_Status = enumMIDIPlayerStatus.Playing
         End If
     End Sub
 
@@ -87,7 +87,7 @@ Public Class clsMIDIFileAPIPlayer
         thecmd = "close music"
         retbuffer = ""
         Call mciSendString(thecmd, retbuffer, 0, 0)
-        m_Status = 0
+        m_Status = enumMIDIPlayerStatus.Stopped
     End Function
 
     Private Function PauseMidi() As Boolean

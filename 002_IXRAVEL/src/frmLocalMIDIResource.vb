@@ -56,13 +56,13 @@ Public Class frmLocalMIDIResource
 
         Dim ShowMIDIFileAttributeMenu, OpenMIDIFileMenu As Object
 
-        ' Status 0 offers Play and 1 offers Stop. Any other value adds neither item.
+        ' Stopped offers Play and Playing offers Stop. Any other value adds neither item.
         Select Case MIDIFileAPIPlayer.Status
-            Case 0
+            Case clsMIDIFileAPIPlayer.enumMIDIPlayerStatus.Stopped
                 Dim PlayLocalMIDIMenu As Object
                 PlayLocalMIDIMenu = New ToolStripMenuItem("播放MIDI", Nothing, AddressOf PlayMIDIFile)
                 MIDIFileMenu.Items.Add(PlayLocalMIDIMenu)
-            Case 1
+            Case clsMIDIFileAPIPlayer.enumMIDIPlayerStatus.Playing
                 Dim StopPlayMenu As Object
                 StopPlayMenu = New ToolStripMenuItem("停止MIDI", Nothing, AddressOf StopPlayMIDIFile)
                 MIDIFileMenu.Items.Add(StopPlayMenu)
