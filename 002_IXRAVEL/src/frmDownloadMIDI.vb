@@ -322,7 +322,7 @@ Partial Public Class frmDownloadMIDI
     Private Sub WriteMIDIInfo()
         Dim objDataTable As New DataTable      'DataTable对象用于设置DataGridView的数据源
         Dim objDataColumn As DataColumn        '暂存中间的表头（列）
-        Dim intIDIFileIndex As Integer         'DownloadMIDIInfo 数组序号 、DataTable对象 objDataTable 的行序号
+        Dim intMIDIFileIndex As Integer         'DownloadMIDIInfo 数组序号 、DataTable对象 objDataTable 的行序号
 
 
         objDataColumn = New DataColumn("ID")           '添加列
@@ -347,8 +347,8 @@ Partial Public Class frmDownloadMIDI
         Dim objLocalMIDIFileXML As New clsLocalMIDIFileXML
         ' DownloadMIDIInfo must already hold the results of a search; this is rebuilt from that
         ' array, so a call after a download only refreshes the Downloaded marks.
-        For intIDIFileIndex = 0 To DownloadMIDIInfo.Length - 1
-            With DownloadMIDIInfo(intIDIFileIndex)
+        For intMIDIFileIndex = 0 To DownloadMIDIInfo.Length - 1
+            With DownloadMIDIInfo(intMIDIFileIndex)
                 objDataTable.Rows.Add(objDataTable.NewRow())
                 objDataTable.Rows(objDataTable.Rows.Count - 1).Item("ID") = .ID
                 objDataTable.Rows(objDataTable.Rows.Count - 1).Item("MIDIName") = .MIDIName
@@ -362,7 +362,7 @@ Partial Public Class frmDownloadMIDI
                 objDataTable.Rows(objDataTable.Rows.Count - 1).Item("Downloaded") = IIf(objLocalMIDIFileXML.MIDIFileInLocalXML(.ID), "√", "")
 
             End With
-        Next intIDIFileIndex
+        Next intMIDIFileIndex
 
         gbxMIDIInfo.Text = "搜索结果 - " & nudPage.Value & "/" & PageCount & " 页"
         ' Limits the page selector to the page count from the latest reply; the group title shows
