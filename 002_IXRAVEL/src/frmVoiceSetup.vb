@@ -188,9 +188,9 @@ Public Class frmVoiceSetup
             ' And/Or do not short-circuit, so every test is evaluated. Several lines can match,
             ' such as microphone and wave-in, and the last match wins the Tag and the value
             ' because the loop never exits early.
-            If CBool(targetType = MixerType.Source And currentLine.ComponentType = MIXERLINE_COMPONENTTYPE.SRC_MICROPHONE) Or _
-               CBool(targetType = MixerType.Source And currentLine.ComponentType = MIXERLINE_COMPONENTTYPE.DST_WAVEIN) Or _
-               CBool(targetType = MixerType.Destination And currentLine.ComponentType = MIXERLINE_COMPONENTTYPE.SRC_WAVEOUT) Then
+            If (targetType = MixerType.Source And currentLine.ComponentType = MIXERLINE_COMPONENTTYPE.SRC_MICROPHONE) Or _
+               (targetType = MixerType.Source And currentLine.ComponentType = MIXERLINE_COMPONENTTYPE.DST_WAVEIN) Or _
+               (targetType = MixerType.Destination And currentLine.ComponentType = MIXERLINE_COMPONENTTYPE.SRC_WAVEOUT) Then
 
                 ' 循环处理输入控件,设置相关属性
                 tbrVolume.LargeChange = 10000
