@@ -31,13 +31,13 @@ Public Class frmVoiceSetup
         AddHandler mMixers.Playback.MixerLineChanged, AddressOf mMixer_MixerLineChanged
 
         'Mixer devices
-        Dim txtMixerDetail As New MixerDetail ' 临时的mixer设备变量
-        txtMixerDetail = New MixerDetail      ' 创建一个新对象,并将它分配给一个MixerDetail类型的临时mixer设备变量  
-        txtMixerDetail.DeviceId = -1 ' USE MICROSOFT SOUND MAPPER - Input or Output device -1表示麦克风或者扬声器
-        txtMixerDetail.MixerName = "主声音捕获驱动程序"
+        Dim SoundMapperDetail As New MixerDetail ' 临时的mixer设备变量
+        SoundMapperDetail = New MixerDetail      ' 创建一个新对象,并将它分配给一个MixerDetail类型的临时mixer设备变量  
+        SoundMapperDetail.DeviceId = -1 ' USE MICROSOFT SOUND MAPPER - Input or Output device -1表示麦克风或者扬声器
+        SoundMapperDetail.MixerName = "主声音捕获驱动程序"
         ' 因为是麦克风,所以 类型 = "输入".
-        txtMixerDetail.SupportWaveIn = True
-        cbxCaptureDevices.Items.Add(txtMixerDetail) ' 将TxtMixerDetail对象添加到outputmixerdevices  
+        SoundMapperDetail.SupportWaveIn = True
+        cbxCaptureDevices.Items.Add(SoundMapperDetail) ' 将SoundMapperDetail对象添加到outputmixerdevices  
 
         ' Add recording devices
         For Each device As MixerDetail In mMixers.Recording.Devices
@@ -48,12 +48,12 @@ Public Class frmVoiceSetup
 
         '-------------------------------------------
 
-        txtMixerDetail = New MixerDetail
-        txtMixerDetail.DeviceId = -1 ' USE MICROSOFT SOUND MAPPER - Input or Output device -1表示麦克风或者扬声器
-        txtMixerDetail.MixerName = "主声音驱动程序"
+        SoundMapperDetail = New MixerDetail
+        SoundMapperDetail.DeviceId = -1 ' USE MICROSOFT SOUND MAPPER - Input or Output device -1表示麦克风或者扬声器
+        SoundMapperDetail.MixerName = "主声音驱动程序"
         ' 因为是扬声器,所以 类型 = "输出"
-        txtMixerDetail.SupportWaveOut = True
-        cbxPlayDevices.Items.Add(txtMixerDetail) ' 将TxtMixerDetail对象添加到outputmixerdevices  
+        SoundMapperDetail.SupportWaveOut = True
+        cbxPlayDevices.Items.Add(SoundMapperDetail) ' 将SoundMapperDetail对象添加到outputmixerdevices  
 
         ' Add play devices
         For Each device As MixerDetail In mMixers.Playback.Devices
