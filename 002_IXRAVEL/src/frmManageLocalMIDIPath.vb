@@ -36,18 +36,18 @@ Public Class frmManageLocalMIDIPath
 
 
     Private Sub WriteLocalMIDIPath()
-        Dim table As DataRow
+        Dim drPath As DataRow
         Dim DataSet As New DataSet
 
         DataSet = ReadXmlFileToDataSet(strLocalMIDIXMLFile)
         '检查XML文件中的本地MIDI目录是否存在，如果不存在，从DataSet中删除
         For i = DataSet.Tables("LocalMIDIPath").Rows.Count - 1 To 0 Step -1
             If i <= DataSet.Tables("LocalMIDIPath").Rows.Count - 1 Then
-                table = DataSet.Tables("LocalMIDIPath").Rows(i)
+                drPath = DataSet.Tables("LocalMIDIPath").Rows(i)
                 ' Folders removed from disk since the last save are dropped, then the pruned list
                 ' is written back so the file matches the grid.
-                If Not (System.IO.Directory.Exists(table("LocalMIDIPathName"))) Then
-                    DataSet.Tables("LocalMIDIPath").Rows.Remove(table)
+                If Not (System.IO.Directory.Exists(drPath("LocalMIDIPathName"))) Then
+                    DataSet.Tables("LocalMIDIPath").Rows.Remove(drPath)
                 End If
             End If
         Next
@@ -115,8 +115,8 @@ Public Class frmManageLocalMIDIPath
             ' Single quotes are doubled so a path containing ' stays a valid filter literal; every
             ' matching row is removed.
             rows = MIDIFilePathDS.Tables("LocalMIDIPath").Select("LocalMIDIPathName='" & Replace(LocalMIDIPathName, "'", "''") & "'")
-            For ROWi = 0 To rows.Length - 1
-                MIDIFilePathDS.Tables("LocalMIDIPath").Rows.Remove(rows(ROWi))
+            For i = 0 To rows.Length - 1
+                MIDIFilePathDS.Tables("LocalMIDIPath").Rows.Remove(rows(i))
             Next
             Call WriteXmlFileFromDataSet(strLocalMIDIXMLFile, MIDIFilePathDS)
 
