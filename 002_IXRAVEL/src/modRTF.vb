@@ -283,13 +283,13 @@ Module modRTF
     End Function
 
     Private Function GetFontItemFromFontItemAndFontID(ByVal strFontItemAndFontID As String)
-        Dim FontID As Integer
+        Dim LeftP As Integer
         Dim strFontItem As String
 
         ' The search for '\' starts at position 4 to skip the "{\fN" prefix. For example,
         ' "{\f1\fswiss Arial;}" gives "\fswiss Arial" once the trailing ";}" is also cut.
-        FontID = strFontItemAndFontID.IndexOf("\", 4)
-        strFontItem = strFontItemAndFontID.Substring(FontID)
+        LeftP = strFontItemAndFontID.IndexOf("\", 4)
+        strFontItem = strFontItemAndFontID.Substring(LeftP)
         strFontItem = strFontItem.Substring(0, strFontItem.Length - 2)
 
         Return strFontItem
