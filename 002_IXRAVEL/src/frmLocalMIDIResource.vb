@@ -31,12 +31,10 @@ Public Class frmLocalMIDIResource
         LocalMIDIFileXMLFile.RefreshLocalMIDIFileXML() '刷新xml文件，把新添加的文件放入xml
         Dim MemberXML As New clsMemberInfoXML(IXRAVELNet.MusicWorld.CurrentUserInfo.MemberID)
         '显示用户设置，比如指定的MIDI等级，是否显示指定MIDI等级
-        Dim byShowMIDILevel As Byte = MemberXML.ShowMIDILevel
         ' NumericUpDown throws if the saved level is outside 0 to 10.
-        nudMIDILevel.Value = byShowMIDILevel
-        Dim bSpecifyShowMIDILevel As Boolean = MemberXML.SpecifyShowMIDILevel
+        nudMIDILevel.Value = MemberXML.ShowMIDILevel
         ' Setting Checked raises CheckedChanged, which enables or disables the level box to match.
-        cbxMIDILevel.Checked = bSpecifyShowMIDILevel
+        cbxMIDILevel.Checked = MemberXML.SpecifyShowMIDILevel
 
         ' Runs after the saved settings are restored, so the first list uses the user's saved
         ' filters.
