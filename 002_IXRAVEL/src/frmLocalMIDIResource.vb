@@ -359,7 +359,7 @@ Public Class frmLocalMIDIResource
                 ' MIDILength is in milliseconds. It is turned into seconds, added to midnight and
                 ' shown as minutes and seconds, so 185000 becomes 03:05. The hour part is not
                 ' shown, so 3725000 also shows as 02:05.
-                dtMIDIFile.Rows(dtMIDIFile.Rows.Count - 1)("MIDILength") = Format(DateAdd(DateInterval.Second, drMIDIFile(j)("MIDILength") / 1 / 1000, CDate("0:0")), "mm:ss")
+                dtMIDIFile.Rows(dtMIDIFile.Rows.Count - 1)("MIDILength") = Format(DateAdd(DateInterval.Second, drMIDIFile(j)("MIDILength") / 1000, CDate("0:0")), "mm:ss")
                 dtMIDIFile.Rows(dtMIDIFile.Rows.Count - 1)("DownloadNum") = drMIDIFile(j)("DownloadNum")
                 dtMIDIFile.Rows(dtMIDIFile.Rows.Count - 1)("ReviewNum") = drMIDIFile(j)("ReviewNum")
                 ' Takes the current member's best record, by hit rate first and then by score.

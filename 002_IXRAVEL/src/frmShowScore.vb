@@ -28,7 +28,7 @@ Public Class frmShowScore
           End If
           ' MIDILength is in milliseconds and is added to midnight for mm:ss display, e.g. 125000
           ' gives 02:05.
-          lblMIDILength.Text = Format(DateAdd(DateInterval.Second, (MIDIFileInfo.MIDILength / 1) / 1000, CDate("0:0")), "mm:ss")
+          lblMIDILength.Text = Format(DateAdd(DateInterval.Second, MIDIFileInfo.MIDILength / 1000, CDate("0:0")), "mm:ss")
           lblBarNum.Text = MIDIFileInfo.BarNum
           lblNoteNum.Text = MIDIFileInfo.NoteNum
           lblDifficulty.Text = Format(MIDIFileInfo.Difficulty, "0.00")
