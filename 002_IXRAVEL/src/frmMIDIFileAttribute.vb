@@ -6,10 +6,10 @@ Public Class frmMIDIFileAttribute
     Public MIDIFileName As String
     Public strType As String
     Private MIDIFileInfo As clsLocalMIDIFileXML.strucMIDIFileInfo
-    Private LocalMIDIFileXML1 As New clsLocalMIDIFileXML
+    Private LocalMIDIFileXML As New clsLocalMIDIFileXML
 
     Private Sub frmMIDIFileAttrbute_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        MIDIFileInfo = LocalMIDIFileXML1.GetMIDIFileInfoFromXML(strType, MIDIFileName)
+        MIDIFileInfo = LocalMIDIFileXML.GetMIDIFileInfoFromXML(strType, MIDIFileName)
 
         ' Any other strType leaves the caption from the designer.
         Select Case strType

@@ -1,8 +1,8 @@
 Public Class frmShowScore
     Private MIDIFileInfo As clsLocalMIDIFileXML.strucMIDIFileInfo
-    Private LocalMIDIFileXML1 As New clsLocalMIDIFileXML
+    Private LocalMIDIFileXML As New clsLocalMIDIFileXML
     Private Sub frmShowScore_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        MIDIFileInfo = LocalMIDIFileXML1.GetMIDIFileInfoFromXML("LocalMIDIFile", IXRAVELMidiInfo.MIDIFile)
+        MIDIFileInfo = LocalMIDIFileXML.GetMIDIFileInfoFromXML("LocalMIDIFile", IXRAVELMidiInfo.MIDIFile)
         Me.Text = "您的成绩 - " & System.IO.Path.GetFileName(MIDIFileInfo.MIDIFileName)
 
         With MidiPlayer
