@@ -159,7 +159,7 @@ Public Class frmMain
                                 ' percussion channel, get the show/play/staff/pedal items. bolChannelItemsAdded
                                 ' ensures one set per channel even when several such instruments
                                 ' appear.
-                                If "0,1,2,3,4,5,6,7,".IndexOf(arrstrInstrumentID(i) & ",") >= 0 And intChannel + 1 <> 10 And bolChannelItemsAdded = False Then
+                                If strShowInstrument.IndexOf(arrstrInstrumentID(i) & ",") >= 0 And intChannel + 1 <> 10 And bolChannelItemsAdded = False Then
 
                                     bolChannelItemsAdded = True
 
@@ -212,10 +212,10 @@ Public Class frmMain
                                     ' sixth and later tracks all share index 5.
                                     IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).color = intNoteColor
                                     If intNoteColor < 5 Then intNoteColor += 1
-                                    ' Key notes in this list get a 36-point dot and all others an
+                                    ' Key notes in StrWhite get a 36-point dot and all others an
                                     ' 18-point dot. The control name is built from keyNote, so
                                     ' keyNote must lie in 21 to 108.
-                                    If "21,23,24,26,28,29,31,33,35,36,38,40,41,43,45,47,48,50,52,53,55,57,59,60,62,64,65,67,69,71,72,74,76,77,79,81,83,84,86,88,89,91,93,95,96,98,100,101,103,105,107,108,".IndexOf(IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).keyNote & ",") >= 0 Then
+                                    If StrWhite.IndexOf(IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).keyNote & ",") >= 0 Then
                                         _frmMIDIPlayer.panKey.Controls.Item("Note" & IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).keyNote).Font = New Font("宋体", 36)
                                     Else
                                         _frmMIDIPlayer.panKey.Controls.Item("Note" & IXRAVELMidiInfo.MidiInfo.TrackInfo(intTrack).keyNote).Font = New Font("宋体", 18)
