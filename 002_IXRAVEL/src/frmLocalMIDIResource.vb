@@ -52,7 +52,7 @@ Public Class frmLocalMIDIResource
         ''构建右键菜单
         Me.MIDIFileMenu.Items.Clear()
 
-        Dim ShowMIDIFileAttributeMenu, OpenMIDIFileMenu As Object
+        Dim ShowMIDIFileAttributeMenu, OpenMIDIFileMenu As ToolStripMenuItem
 
         ' Stopped offers Play and Playing offers Stop. Any other value adds neither item.
         Select Case MIDIFileAPIPlayer.Status
@@ -72,9 +72,9 @@ Public Class frmLocalMIDIResource
         ' Opening a song follows the main window's File menu, so it is blocked whenever that menu
         ' is disabled.
         If bolFileMenuEnabled = True Then
-            CType(OpenMIDIFileMenu, ToolStripMenuItem).Enabled = True
+            OpenMIDIFileMenu.Enabled = True
         Else
-            CType(OpenMIDIFileMenu, ToolStripMenuItem).Enabled = False
+            OpenMIDIFileMenu.Enabled = False
         End If
 
         ShowMIDIFileAttributeMenu = New ToolStripMenuItem("详细信息", Nothing, AddressOf MIDIFileAttribute)
