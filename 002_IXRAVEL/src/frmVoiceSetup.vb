@@ -313,7 +313,7 @@ Public Class frmVoiceSetup
             End If
 
             SpeexEncoder = New SpeexCodec.SpeexEncoder(SpeexCodec.BandMode.Wide, 8)
-            CaptureAudioDevice = New CaptureAudioDevice(CaptureDevicesCollection(cbxCaptureDevices.SelectedIndex).DriverGuid, CInt(SpeexEncoder.Frame_Size))
+            CaptureAudioDevice = New CaptureAudioDevice(CaptureDevicesCollection(cbxCaptureDevices.SelectedIndex).DriverGuid, SpeexEncoder.Frame_Size)
 
             If Not (PlayAudioDevice Is Nothing) Then
                 PlayAudioDevice.Dispose()
@@ -321,7 +321,7 @@ Public Class frmVoiceSetup
 
             SpeexDecoder = New SpeexCodec.SpeexDecoder(SpeexCodec.BandMode.Wide)
             ' DirectSound needs a window handle to set its cooperative level.
-            PlayAudioDevice = New PlayAudioDevice(PlayDevicesCollection(cbxPlayDevices.SelectedIndex).DriverGuid, Me.Handle, CInt(SpeexDecoder.Frame_Size))
+            PlayAudioDevice = New PlayAudioDevice(PlayDevicesCollection(cbxPlayDevices.SelectedIndex).DriverGuid, Me.Handle, SpeexDecoder.Frame_Size)
 
             ' Only capture is started here. Playback is fed by each NewVoice event through Write.
             CaptureAudioDevice.Start()
