@@ -47,22 +47,22 @@ Public Class frmMain
                 End While
 
 
-                Dim vOldAssemblyName As Version
+                Dim verOldVersion As Version
                 Try
-                    vOldAssemblyName = System.Reflection.AssemblyName.GetAssemblyName(Path + "\IXRAVEL.exe").Version
+                    verOldVersion = System.Reflection.AssemblyName.GetAssemblyName(Path + "\IXRAVEL.exe").Version
                 Catch ex As Exception
-                    vOldAssemblyName = New Version("0.0.0.0")
+                    verOldVersion = New Version("0.0.0.0")
                 End Try
 
-                Dim vNewAssemblyName As Version
+                Dim verNewVersion As Version
                 Try
-                    vNewAssemblyName = System.Reflection.AssemblyName.GetAssemblyName(Path + "\Update\IXRAVEL.exe").Version
+                    verNewVersion = System.Reflection.AssemblyName.GetAssemblyName(Path + "\Update\IXRAVEL.exe").Version
                 Catch ex As Exception
-                    vNewAssemblyName = New Version("0.0.0.0")
+                    verNewVersion = New Version("0.0.0.0")
                 End Try
 
                 lblDescription1.Text = "在线升级程序正准备将您的 IXRAVEL 客户端程序从"
-                lblDescription2.Text = "从版本：" & vOldAssemblyName.ToString & " 升级到版本：" & vNewAssemblyName.ToString
+                lblDescription2.Text = "从版本：" & verOldVersion.ToString & " 升级到版本：" & verNewVersion.ToString
 
             Else
                 MsgBox("没有更新的 IXRAVEL 客户端程序可以更新。", MsgBoxStyle.Exclamation, "IXRAVEL 客户端升级")
