@@ -79,22 +79,22 @@ Public Class frmMain
     End Sub
 #End Region
 
-    Private Function FindProcess(ByVal comObjProcessName As String) As Boolean
-        Dim Process As System.Diagnostics.Process() =
-      System.Diagnostics.Process.GetProcessesByName(comObjProcessName)
+    Private Function FindProcess(ByVal strProcessName As String) As Boolean
+        Dim Processes As System.Diagnostics.Process() =
+      System.Diagnostics.Process.GetProcessesByName(strProcessName)
 
-        For Each Proc As System.Diagnostics.Process In Process
+        For Each Proc As System.Diagnostics.Process In Processes
             FindProcess = True
             Exit For
         Next
     End Function
 
-    Private Sub KillProcess(ByVal comObjProcessName As String)
-        Dim BnProcesses As System.Diagnostics.Process() =
-     System.Diagnostics.Process.GetProcessesByName(comObjProcessName)
+    Private Sub KillProcess(ByVal strProcessName As String)
+        Dim Processes As System.Diagnostics.Process() =
+     System.Diagnostics.Process.GetProcessesByName(strProcessName)
 
-        For Each BnProcess As System.Diagnostics.Process In BnProcesses
-            BnProcess.Kill()
+        For Each Proc As System.Diagnostics.Process In Processes
+            Proc.Kill()
         Next
     End Sub
 End Class
