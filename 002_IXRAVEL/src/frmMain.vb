@@ -1080,7 +1080,7 @@ EndLoop:
     ''' 退出软件
     ''' </summary>
     Private Sub ExitApp(ByVal sender As Object, ByVal e As System.EventArgs)
-        Me.Dispose()
+        Me.Close()
 
     End Sub
 

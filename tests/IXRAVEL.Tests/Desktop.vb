@@ -13,6 +13,17 @@ Public Module Desktop
         Return Process.Start(psi)
     End Function
 
+    ''' <summary>在 folder 里启动 IXRAVEL 并运行 body；之后仍在运行的程序被结束。</summary>
+    Public Sub WithClient(ByVal folder As String, ByVal body As Action(Of Process))
+        Using client As Process = StartProgram(Path.Combine(folder, "IXRAVEL.exe"), folder)
+            Try
+                body(client)
+            Finally
+                If Not client.HasExited Then client.Kill()
+            End Try
+        End Using
+    End Sub
+
     Public Function XDoTool(ByVal args As String) As String
         Return ProgramOutput("xdotool", args)
     End Function
@@ -45,6 +56,19 @@ Public Module Desktop
     Public Sub PressKey(ByVal windowId As String, ByVal key As String)
         XDoTool("windowfocus --sync " & windowId & " key " & key)
     End Sub
+
+    ''' <summary>等待 IXRAVEL 的演奏窗体出现，返回各窗口名：没有服务器时先以标题为 IXRAVEL 的消息框提示网络连接失败，确认后继续启动。</summary>
+    Public Function WaitForPlayer() As String()
+        Dim deadline As Date = Now.AddSeconds(60)
+        Dim names() As String = {}
+        Do
+            names = WindowNames()
+            If names.Contains("frmMIDIPlayer") Then Exit Do
+            Dim message As String = WaitForWindow("IXRAVEL", 1)
+            If message <> "" Then PressKey(message, "Return")
+        Loop While Now < deadline
+        Return names
+    End Function
 
     ''' <summary>用 Reflection.Emit 写出名为 IXRAVEL、带版本号的程序：启动时把版本写入同目录的 started.txt。</summary>
     Public Sub WriteClientProgram(ByVal target As String, ByVal version As String)
