@@ -591,7 +591,22 @@ static void reader_free(struct job *j)
     free(r);
 }
 
-/* Parses one input line and delivers it. */
+/* One MIDI-in message on its way into the program. */
+struct in_call {
+    struct midi_in_reader *r;
+    DWORD msg, stamp;
+};
+
+static void *in_call_thread(void *arg)
+{
+    struct in_call *c = arg;
+    c->r->cb(c->r->handle, MIM_DATA, c->r->instance, c->msg, c->stamp);
+    return NULL;
+}
+
+/* Parses one input line and delivers it.  Each message is delivered on a thread of
+ * its own that ends with the callback: Mono's exit waits for every thread that has
+ * called into the program, and the reader lives on until the device is closed. */
 static void reader_line(struct midi_in_reader *r, char *line)
 {
     char *hash = strchr(line, '#');
@@ -623,8 +638,10 @@ static void reader_line(struct midi_in_reader *r, char *line)
     if (count > 2)
         msg |= (DWORD)bytes[2] << 16;
     DWORD stamp = (DWORD)((now_ns() - r->start_ns) / 1000000LL);
-    if (r->cb && !atomic_load(&r->job.stop))
-        r->cb(r->handle, MIM_DATA, r->instance, msg, stamp);
+    struct in_call call = { r, msg, stamp };
+    pthread_t t;
+    if (r->cb && !atomic_load(&r->job.stop) && pthread_create(&t, NULL, in_call_thread, &call) == 0)
+        pthread_join(t, NULL);
 }
 
 static void *reader_thread(void *arg)

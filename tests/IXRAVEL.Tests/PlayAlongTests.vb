@@ -9,7 +9,7 @@ Public Class PlayAlongTests
         Boot()
     End Sub
 
-    ''' <summary>替身读输入的线程一旦回调进程序就不会自己结束，会拖住进程退出：每个测试后关掉 MIDI 键盘、清空输入再打开。</summary>
+    ''' <summary>每个测试后关掉 MIDI 键盘、清空输入再打开：下一个测试从空的输入开始。</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         IXRAVELInstrument.Close()
         File.WriteAllText(MidiInFile, "")
