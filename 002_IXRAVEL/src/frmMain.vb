@@ -1176,7 +1176,7 @@ EndLoop:
         frmViewMemberRank.ShowDialog()
     End Sub
 
-    Private Sub EnterMusicWorld(ByVal sender As Object, ByVal e As System.EventArgs)
+    Friend Sub EnterMusicWorld(ByVal sender As Object, ByVal e As System.EventArgs)
         If IXRAVELNet.MusicWorld.LoginServerStatus = LoginServerStatusCode.登录成功 Then
             _frmMusicWorld.Show()
             _frmMusicWorld.Focus()

@@ -477,7 +477,7 @@ Module modMain
                 MessageBox(_frmMain, "登录YOPOYA用户账号或口令错误", vbExclamation, "IXRAVEL - 用户账号或口令错误")
             Case LoginServerStatusCode.登录成功
                 SetControlProperty(_frmMain, DirectCast(_frmMain.ms.Items("NetMenu"), ToolStripMenuItem).DropDownItems("EnterMusicWorldMenu"), "text", "显示YOPOYA音乐世界")
-                SetControlProperty(_frmMusicWorld, _frmMusicWorld, "Visible", True)
+                _frmMain.EnterMusicWorld(Nothing, Nothing)
                 LoadMemberInfoXMLFile(IXRAVELNet.MusicWorld.CurrentUserInfo.MemberID)
                 With IXRAVELMidiInfo.MidiInfo
                     If .MIDIResourceID > 0 Then IXRAVELNet.RequestMIDIHighestScore(.MIDIResourceID, IXRAVELNet.MusicWorld.CurrentUserInfo.MemberID)
