@@ -85,9 +85,8 @@ Public Class MainWindowTests
         CloseScore()
     End Sub
 
-    ''' <summary>音乐世界显示着，是最前面的 MDI 子窗口(xwininfo 先列出最上层的窗口)</summary>
+    ''' <summary>音乐世界是最前面的 MDI 子窗口(xwininfo 先列出最上层的窗口)</summary>
     Private Shared Sub AssertMusicWorldInFront()
-        WaitUntil(Function() Ui(Function() _frmMusicWorld.Visible))
         Dim stack As String() = ProgramOutput("xwininfo", "-root -tree").Split(ControlChars.Lf)
         Assert.InRange(Array.FindIndex(stack, Function(l) l.Contains("""frmMusicWorld""")), 0, Array.FindIndex(stack, Function(l) l.Contains("""frmMIDIPlayer""")))
     End Sub
@@ -99,6 +98,7 @@ Public Class MainWindowTests
         WaitUntil(Function() Ui(Function() _frmMusicWorld.Visible))
         Ui(Sub() tsTop.Items("HideMusicWorld").PerformClick())
         Click("NetMenu", "EnterMusicWorldMenu")
+        Assert.True(Ui(Function() _frmMusicWorld.Visible))
         AssertMusicWorldInFront()
         Ui(Sub()
                MenuItem("NetMenu").ShowDropDown()                          '菜单打开时 退出YOPOYA音乐世界 才可用
@@ -106,6 +106,7 @@ Public Class MainWindowTests
            End Sub)
         WaitUntil(Function() IXRAVELNet.MusicWorld.LoginServerStatus = LoginServerStatusCode.未登录 AndAlso Not Ui(Function() _frmMusicWorld.Visible))
         LoginThroughTheDialog("alice", "alice123")
+        WaitUntil(Function() Ui(Function() _frmMusicWorld.Visible))
         AssertMusicWorldInFront()
     End Sub
 End Class

@@ -303,8 +303,8 @@ Public Class NetworkTests
             WriteClientProgram(Path.Combine(srv.DataFolder, "Update", "IXRAVEL.exe"), "1.0.1.0")
             Dim config As String = Path.Combine(folder, "IXRAVEL.exe.config")
             File.WriteAllText(config, File.ReadAllText(config).Replace(">7701<", ">" & srv.Port & "<").Replace(">7702<", ">" & (srv.Port + 10) & "<").Replace("127.0.0.1:7780", "127.0.0.1:" & (srv.Port + 1)))
-            Using client As Process = StartProgram(Path.Combine(folder, "IXRAVEL.exe"), folder)
-                Try
+            WithClient(folder,
+                Sub(client)
                     Dim prompt As String = WaitForWindow("升级 IXRAVEL 客户端", 60)
                     Assert.NotEqual("", prompt)
                     Assert.Equal("1.0.1.0", Reflection.AssemblyName.GetAssemblyName(Path.Combine(folder, "Update", "IXRAVEL.exe")).Version.ToString)
@@ -319,10 +319,7 @@ Public Class NetworkTests
                     Dim started As String = Path.Combine(folder, "started.txt")
                     Assert.True(StandInServer.WaitFor(Function() File.Exists(started), 30000))
                     Assert.Equal("1.0.1.0", File.ReadAllText(started))
-                Finally
-                    If Not client.HasExited Then client.Kill()
-                End Try
-            End Using
+                End Sub)
         End Using
     End Sub
 End Class
