@@ -47,9 +47,15 @@ Public Class ServerMIDITests
         strLocalMIDIXMLFile = Saved
     End Sub
 
-    ''' <summary>只读 LocalMIDI.dat：每次 New 都会重写文件，会盖掉接收线程刚写入的应答</summary>
+    ''' <summary>不 New：每次 New 都会重写文件，会盖掉接收线程刚写入的应答</summary>
     Private Function Info(ByVal file As String) As clsLocalMIDIFileXML.strucMIDIFileInfo
         Return LocalXML.GetMIDIFileInfoFromXML("LocalMIDIFile", file)
+    End Function
+
+    ''' <summary>等应答时只读 LocalMIDI.dat：Info 也会读了再写回整个文件，会盖掉其间写入的应答。取 table 中合 filter 的行里 column 最大的值</summary>
+    Private Shared Function Stored(ByVal table As String, ByVal filter As String, ByVal column As String) As Object
+        Dim rows() As Data.DataRow = ReadXmlFileToDataSet(strLocalMIDIXMLFile).Tables(table).Select(filter, column & " desc")
+        Return If(rows.Length = 0, Nothing, rows(0)(column))
     End Function
 
     Private Shared Function Titled(ByVal title As String) As String()
@@ -78,7 +84,7 @@ Public Class ServerMIDITests
         Dim other As String = TempFile("other.mid")
         File.Copy(Song, other)
         Call New clsLocalMIDIFileXML().SaveMIDIFileInfoInXML("LocalMIDIFile", Song)
-        Assert.True(Pump(Function() Info(Song).MIDITitle = "小星星" AndAlso Info(Song).MemberHighestHitRate >= 92 AndAlso Info(Song).DownloadNum >= 12))
+        Assert.True(Pump(Function() Stored("LocalMIDIFile", "ID=1", "Title") = "小星星" AndAlso Stored("HighestScore", "ID=1", "HitRate") >= 92 AndAlso Stored("LocalMIDIFile", "ID=1", "DownloadNum") >= 12))
         With Info(Song)
             Assert.Equal("莫扎特|儿歌|入门曲|1|2|4", .Author & "|" & .Category & "|" & .Remarks & "|" & .Level & "|" & .ReviewNum & "|" & .Rating)
             Assert.Equal("爱丽丝/爱丽丝", .Uploader.NickName & "/" & .HighestScoreMember.NickName)
@@ -211,7 +217,7 @@ Public Class ServerMIDITests
     <Fact>
     Public Sub BetterScoreIsUploadedAndOnlyABetterOne()
         Call New clsLocalMIDIFileXML().SaveMIDIFileInfoInXML("LocalMIDIFile", Song)
-        Assert.True(Pump(Function() Info(Song).YourHighestHitRate = 92))
+        Assert.True(Pump(Function() Stored("HighestScore", "ID=1 AND MemberID=10001", "HitRate") = 92))
         IXRAVELMidiInfo.MIDIFile = Song
         Dim canUpload = Function(played As Integer, hits As Integer, score As Integer, normalSpeed As Boolean) As frmShowScore
                             MidiPlayer.PlayedNoteCount = played
@@ -230,7 +236,7 @@ Public Class ServerMIDITests
         Dim better As frmShowScore = canUpload(20, 19, 330, True)
         Assert.Equal("95", better.lblYourHitRate.Text)
         better.btnConfirm.PerformClick()
-        Assert.True(Pump(Function() Info(Song).YourHighestHitRate = 95))
+        Assert.True(Pump(Function() Stored("HighestScore", "ID=1 AND MemberID=10001", "HitRate") = 95))
         With Info(Song)
             Assert.Equal("330/95/330/爱丽丝", .YourHighestScore & "/" & .MemberHighestHitRate & "/" & .MemberHighestScore & "/" & .HighestScoreMember.NickName)
         End With
